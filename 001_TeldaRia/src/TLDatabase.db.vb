@@ -7,27 +7,27 @@ Imports System.Resources
 ''' All state is Shared, so the whole process uses one connection, one database type and one open
 ''' counter. Every helper below works through these.
 ''' </summary>
-Public Class TL2Database
+Public Module TL2Database
     ' This file contains helper methods for accessing the database. Database-level
     ' methods usually reside here.
 
-    Private Shared Connection As Data.Common.DbConnection
+    Private Connection As Data.Common.DbConnection
     ''' <summary>
     ''' MyDatabaseType is the provider invariant name passed to DbProviderFactories, and it drives
     ''' every provider-specific branch in this class.
     ''' </summary>
-    Private Shared MyDatabaseType As String
+    Private MyDatabaseType As String
     ''' <summary>
     ''' ConnectionCount is changed only by dbConnect and dbDisconnect.
     ''' </summary>
-    Private Shared ConnectionCount As Integer
+    Private ConnectionCount As Integer
 
     ''' <summary>
     ''' Only single quotes are doubled; every other character, backslash included, passes through
     ''' unchanged. Example: O'Brien becomes 'O''Brien'. Nothing becomes '', an empty SQL string
     ''' literal rather than NULL.
     ''' </summary>
-    Public Shared Function QuoteStringSQL(ByVal the_string As String) As String
+    Public Function QuoteStringSQL(ByVal the_string As String) As String
         ' Used for quoting strings inside SQL so that the database doesn't have any
         ' problems with the strings. i.e. "Strings like this aren't always easy to
         ' work with so \ characters need to be 'fixed'."
@@ -45,7 +45,7 @@ Public Class TL2Database
     ''' The ALTER/CREATE check uses StartsWith, so a statement with leading whitespace or comments
     ''' is not given the MEMO/text rewrite.
     ''' </summary>
-    Private Shared Function FixDbSpecificSQL(ByVal CommandText As String) As String
+    Private Function FixDbSpecificSQL(ByVal CommandText As String) As String
         ' Fix Database-Specific SQL syntax to make it more generic.
         Select Case MyDatabaseType
             ' Under SQLite, a column declared INTEGER PRIMARY KEY is the rowid alias and is
@@ -78,7 +78,7 @@ Public Class TL2Database
         Return CommandText
     End Function
 
-    Private Shared Sub SetDatabaseType(ByVal dbFileName As String)
+    Private Sub SetDatabaseType(ByVal dbFileName As String)
         ' Set the type of database we are dealing with based solely on the filename - this
         ' will also probably work OK with connection strings. If the file extension is
         ' not recognized, assume we are dealing with ODBC.
@@ -94,7 +94,7 @@ Public Class TL2Database
         End Select
     End Sub
 
-    Friend Shared Function NewCommand(CommandText As String) As Data.Common.DbCommand
+    Friend Function NewCommand(CommandText As String) As Data.Common.DbCommand
         ' Create a new command for the current database.
         Dim command As Data.Common.DbCommand
         ' Every command passes through FixDbSpecificSQL, so SQL written in Access syntax is
@@ -117,7 +117,7 @@ Public Class TL2Database
         Return command
     End Function
 
-    Friend Shared Function NewCommand(CommandText As String, ByRef Transaction As Data.Common.DbTransaction) As Data.Common.DbCommand
+    Friend Function NewCommand(CommandText As String, ByRef Transaction As Data.Common.DbTransaction) As Data.Common.DbCommand
         ' Create a new command for the current database. It takes a transaction parameter
         ' so that the command can be executed within the given transaction.
         Dim command As Data.Common.DbCommand
@@ -136,7 +136,7 @@ Public Class TL2Database
         Return command
     End Function
 
-    Friend Shared Function GetLastRowIDQueryText() As String
+    Friend Function GetLastRowIDQueryText() As String
         ' Return the query text needed to obtain the ID of the most recently changed row
         Const SQLiteLastRowQuery As String = "SELECT last_insert_rowid()"
         Const AccessLastRowQuery As String = "SELECT @@identity"
@@ -156,7 +156,7 @@ Public Class TL2Database
         End Select
     End Function
 
-    Private Shared Function MakeConnectionString(ByVal dbFileName As String) As String
+    Private Function MakeConnectionString(ByVal dbFileName As String) As String
         Dim ConnStringBuilder As System.Data.Common.DbConnectionStringBuilder
         Try
             ' Create the connection string for the current database type with the given filename.
@@ -183,7 +183,7 @@ Public Class TL2Database
         Return ConnStringBuilder.ConnectionString
     End Function
 
-    Private Shared Function CreateDbConnection(ByVal providerName As String) As Data.Common.DbConnection
+    Private Function CreateDbConnection(ByVal providerName As String) As Data.Common.DbConnection
         Dim theConnection As Data.Common.DbConnection = Nothing
         Try
             theConnection = Data.Common.DbProviderFactories.GetFactory(providerName).CreateConnection()
@@ -208,7 +208,7 @@ Public Class TL2Database
         Return theConnection
     End Function
 
-    Public Shared Sub OpenDatabase(ByVal dbFileName As String)
+    Public Sub OpenDatabase(ByVal dbFileName As String)
         Connection = Nothing
         ' Any "=" in the argument makes it a connection string rather than a file name. For those
         ' the provider is inferred, no file-existence check is made, and the string is used
@@ -283,7 +283,7 @@ Public Class TL2Database
         End Try
     End Sub
 
-    Public Shared Sub OpenDatabase(ByVal dbConnection As Data.Common.DbConnection)
+    Public Sub OpenDatabase(ByVal dbConnection As Data.Common.DbConnection)
         ' Note: this routine does NOT set the correct MyDatabaseType! Code that calls
         ' this routine should call SetDatabaseType() themselves after calling this
         ' routine to make sure the correct database type is selected. This is better
@@ -304,7 +304,7 @@ Public Class TL2Database
         End If
     End Sub
 
-    Public Shared Sub OpenDatabase()
+    Public Sub OpenDatabase()
         ' Connection must already exist from an earlier OpenDatabase(String) or
         ' OpenDatabase(DbConnection) call. This overload only reopens it and never chooses a
         ' database or a type.
@@ -327,7 +327,7 @@ Public Class TL2Database
     ''' The connection object and its connection string are kept, so a later OpenDatabase() or
     ''' dbConnect can reopen the same database.
     ''' </summary>
-    Public Shared Sub CloseDatabase()
+    Public Sub CloseDatabase()
         If Connection IsNot Nothing Then
             If Connection.State <> ConnectionState.Closed Then
                 Try
@@ -340,7 +340,7 @@ Public Class TL2Database
         End If
     End Sub
 
-    Public Shared Sub ForceCloseDatabase()
+    Public Sub ForceCloseDatabase()
         If Connection IsNot Nothing Then
             If Connection.State <> ConnectionState.Closed Then
                 Try
@@ -356,7 +356,7 @@ Public Class TL2Database
         End If
     End Sub
 
-    Public Shared Sub CreateNewDatabase(ByVal newDBFileName As String)
+    Public Sub CreateNewDatabase(ByVal newDBFileName As String)
         ' An existing file is accepted as is: no type is set and no tables are checked.
         ' CheckDatabase is what brings an existing file's schema up to date.
         If My.Computer.FileSystem.FileExists(newDBFileName) Then
@@ -418,7 +418,7 @@ Public Class TL2Database
         CloseDatabase()
     End Sub
 
-    Private Shared Sub CreateTables()
+    Private Sub CreateTables()
         OpenDatabase()
         ' ConnectionState on the left is this class's Shared property and on the right is the
         ' System.Data enum. The property reports Closed when Connection is Nothing, so the whole
@@ -1833,7 +1833,7 @@ Public Class TL2Database
         CloseDatabase()
     End Sub
 
-    Private Shared Sub LoadStates()
+    Private Sub LoadStates()
         ' States.txt is read from a Resources folder beside the program, not from the database
         ' folder.
         Dim TheFileName As String = System.IO.Path.Combine(My.Application.Info.DirectoryPath, "Resources\States.txt")
@@ -1876,7 +1876,7 @@ Public Class TL2Database
     ''' up by OpenDatabase. My.Settings.MinimumDBVersion must parse as a Version, e.g.
     ''' "major.minor.build.revision", or the New Version call throws.
     ''' </summary>
-    Public Shared Sub CheckDatabase()
+    Public Sub CheckDatabase()
         ' When the database is opened by the user, this is called to check the structure
         ' of the database and make any updates needed.
 
@@ -1897,7 +1897,7 @@ Public Class TL2Database
     ''' Reports Closed when there is no connection object, so callers can test this before any
     ''' database is chosen.
     ''' </summary>
-    Public Shared ReadOnly Property ConnectionState() As ConnectionState
+    Public ReadOnly Property ConnectionState() As ConnectionState
         Get
             If Connection Is Nothing Then
                 Return ConnectionState.Closed
@@ -1907,7 +1907,7 @@ Public Class TL2Database
         End Get
     End Property
 
-    Public Shared ReadOnly Property ConnectionString() As String
+    Public ReadOnly Property ConnectionString() As String
         Get
             If Connection Is Nothing Then
                 Return String.Empty
@@ -1917,7 +1917,7 @@ Public Class TL2Database
         End Get
     End Property
 
-    Public Shared ReadOnly Property DatabaseReady() As Boolean
+    Public ReadOnly Property DatabaseReady() As Boolean
         Get
             If Connection Is Nothing Then
                 Return False
@@ -1931,7 +1931,7 @@ Public Class TL2Database
         End Get
     End Property
 
-    Public Shared Function DatabaseFileName() As String
+    Public Function DatabaseFileName() As String
         If Connection Is Nothing Then
             Return String.Empty
         Else
@@ -1954,7 +1954,7 @@ Public Class TL2Database
     ''' Both the column name and the table name are compared after LCase, so "Email" and "email"
     ''' count as the same column.
     ''' </summary>
-    Public Shared Function ColumnExists(ByVal theColumnName As String, ByVal theTableName As String) As Boolean
+    Public Function ColumnExists(ByVal theColumnName As String, ByVal theTableName As String) As Boolean
         Dim ColCt As Integer
         Dim result As Boolean = False
         Try
@@ -1976,7 +1976,7 @@ Public Class TL2Database
         Return result
     End Function
 
-    Public Shared Function TableExists(ByVal theTableName As String) As Boolean
+    Public Function TableExists(ByVal theTableName As String) As Boolean
         Dim TblCt As Integer
         Dim result As Boolean = False
         Try
@@ -1995,7 +1995,7 @@ Public Class TL2Database
         Return result
     End Function
 
-    Public Shared Function GetDatabaseVersion() As Version
+    Public Function GetDatabaseVersion() As Version
         ' dbConnect throws a DataException when the connection cannot be opened. That exception is
         ' not caught here and reaches the caller.
         dbConnect()
@@ -2039,7 +2039,7 @@ Public Class TL2Database
         dbDisconnect()
         Return theVersion
     End Function
-    Public Shared Sub SetDatabaseVersion(ByVal newVersion As Version)
+    Public Sub SetDatabaseVersion(ByVal newVersion As Version)
         ' Note: there is a minimum acceptable version for the database. To prevent the
         ' database version from moving 'backwards' because of a mistake, we ignore updates
         ' to something LOWER than the current version number.
@@ -2069,7 +2069,7 @@ Public Class TL2Database
     ''' or OpenDatabase(DbConnection) has run. Every failure, including "not initialized", is
     ''' rethrown as this one general DataException.
     ''' </summary>
-    Public Shared Sub dbConnect()
+    Public Sub dbConnect()
         ' Ensures that the database is open. Note that when using database access
         ' helper routines the database is automatically kept open; as soon as the
         ' routine is finished the database is re-closed. The database should also
@@ -2087,7 +2087,7 @@ Public Class TL2Database
         ConnectionCount += 1
     End Sub
 
-    Public Shared Sub dbDisconnect()
+    Public Sub dbDisconnect()
         ' dbDisconnect only lowers the counter; the connection stays in whatever state it was in.
         ' Extra calls can take the count below zero.
         ConnectionCount -= 1
@@ -2098,7 +2098,7 @@ Public Class TL2Database
         End If
     End Sub
 
-    Public Shared Function GetOldUserTemplates() As ArrayList
+    Public Function GetOldUserTemplates() As ArrayList
         Dim templates As New ArrayList
         dbConnect()
         If ConnectionState = ConnectionState.Open Then
@@ -2138,7 +2138,7 @@ Public Class TL2Database
         dbDisconnect()
         Return templates
     End Function
-    Public Shared Function GetStateAbbreviations() As ArrayList
+    Public Function GetStateAbbreviations() As ArrayList
         ' Get a list of all of our state abbreviations.
         Dim stateabbreviations As New ArrayList
         dbConnect()
@@ -2166,7 +2166,7 @@ Public Class TL2Database
         Return stateabbreviations
     End Function
 
-    Public Shared Function GetFullStateName(ByVal theAbbreviation As String) As String
+    Public Function GetFullStateName(ByVal theAbbreviation As String) As String
         ' Get the full state name for the given abbreviation.
         Dim thestate As String = String.Empty
         dbConnect()
@@ -2194,7 +2194,7 @@ Public Class TL2Database
         Return thestate
     End Function
 
-    Private Shared Function IsMatch(ByVal ssn1 As String, ByVal ssn2 As String, Optional ByVal name1 As String = "", Optional ByVal name2 As String = "") As Boolean
+    Private Function IsMatch(ByVal ssn1 As String, ByVal ssn2 As String, Optional ByVal name1 As String = "", Optional ByVal name2 As String = "") As Boolean
         ' The test is symmetric, so callers may pass the record first or the search value first.
         ' Rules: two equal non-empty SSNs match. If either SSN is empty, equal names decide. Two
         ' different non-empty SSNs never match, even with equal names. Examples: ("123","123")
@@ -2210,7 +2210,7 @@ Public Class TL2Database
         Return False
     End Function
 
-    Public Shared Function CheckForConflictsOfInterest(ByVal theSSN As String, ByVal theName As String, ByVal currentCaseID As Integer) As ArrayList
+    Public Function CheckForConflictsOfInterest(ByVal theSSN As String, ByVal theName As String, ByVal currentCaseID As Integer) As ArrayList
         Dim coiList As New ArrayList
         ' VB identifiers are case-insensitive, so ID and Id are this one variable, reused by every
         ' TryParse loop below.
@@ -2410,7 +2410,7 @@ Public Class TL2Database
     ''' Parties are gathered in the order the loops appear: case type first, then each source's own
     ''' order.
     ''' </summary>
-    Public Shared Function GetAllParties() As ArrayList
+    Public Function GetAllParties() As ArrayList
         Dim thelist As New ArrayList
         ' This'll cover Criminal Cases.
         For Each person As Criminal.MA.Person In Criminal.MA.Person.GetPeople
@@ -2502,7 +2502,7 @@ Public Class TL2Database
         Return thelist
     End Function
 
-    Public Shared Function GetAllAttorneys() As ArrayList
+    Public Function GetAllAttorneys() As ArrayList
         Dim thelist As New ArrayList
         ' This'll cover Criminal Cases.
         For Each person As Criminal.MA.Attorney In Criminal.MA.Attorney.GetAttorneys
@@ -2651,7 +2651,7 @@ Public Class TL2Database
         Return thelist
     End Function
 
-    Public Shared Sub FixProbateDecedentPTypes()
+    Public Sub FixProbateDecedentPTypes()
         ' In one version of Tracker, Decedents were being added with "Decedent's Heir"
         ' as the party type instead of "Decedent Heir" - this is a problem since the underlying
         ' party types are hard coded. This code searches the db for party types that are
@@ -2699,4 +2699,4 @@ Public Class TL2Database
         dbDisconnect()
     End Sub
 
-End Class
+End Module

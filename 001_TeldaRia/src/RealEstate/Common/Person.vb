@@ -746,10 +746,10 @@ Public Class Person
             ' That includes hasChanged, the derived name and address forms and the Attorney
             ' display properties. Two records with the same data but different hasChanged flags
             ' are unequal, and a comparison runs each getter's side effects and lookups.
-            Dim theProperties() As PropertyInfo = thisType.GetProperties(BindingFlags.DeclaredOnly Or BindingFlags.Instance Or BindingFlags.Public)
+            Dim theProperties() As System.Reflection.PropertyInfo = thisType.GetProperties(BindingFlags.DeclaredOnly Or BindingFlags.Instance Or BindingFlags.Public)
             Dim isEqual As Boolean = False
-            For Each thisProperty As PropertyInfo In theProperties
-                Dim otherProperty As PropertyInfo = otherType.GetProperty(thisProperty.Name)
+            For Each thisProperty As System.Reflection.PropertyInfo In theProperties
+                Dim otherProperty As System.Reflection.PropertyInfo = otherType.GetProperty(thisProperty.Name)
                 Dim thisValue As Object = thisProperty.GetValue(Me, Nothing)
                 Dim otherValue As Object = otherProperty.GetValue(obj, Nothing)
                 If thisValue IsNot Nothing And otherValue IsNot Nothing Then

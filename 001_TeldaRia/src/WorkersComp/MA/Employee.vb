@@ -1150,9 +1150,9 @@ Public Class Employee
             theObject.zip = zip
             theObject.phone = phone
             returnItem = theObject
-        ElseIf theType Is GetType(TeldaRia.WorkersComp.ConsultationData) Then
+        ElseIf theType Is GetType(TeldaRia.ConsultationData) Then
             ' Only the full name and the SSN are passed.
-            returnItem = New TeldaRia.WorkersComp.ConsultationData With {
+            returnItem = New TeldaRia.ConsultationData With {
                 .name = nameFML,
                 .ssn = ssn
             }

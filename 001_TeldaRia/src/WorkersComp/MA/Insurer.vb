@@ -1072,7 +1072,7 @@ Public Class Insurer
                 .phone = Me.phone
             End With
             Return newObject
-        ElseIf theType Is GetType(TeldaRia.WorkersComp.MA.ConsultationData) Then
+        ElseIf theType Is GetType(TeldaRia.ConsultationData) Then
             newObject = New ConsultationData()
             With CType(newObject, ConsultationData)
                 .name = Me.name

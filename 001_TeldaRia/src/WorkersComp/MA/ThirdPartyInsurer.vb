@@ -1037,9 +1037,9 @@ Public Class ThirdPartyInsurer
                 Return New TeldaRia.TLCommon.CommonParty With {.case_id = Me.case_id, .role = "Third Party Insurer", .firstName = Me.name, .nameFML = Me.name, .address1 = Me.address1, .address2 = Me.address2, .city = Me.city, .state = Me.state, .stateFull = Me.stateFull, .zip = Me.zip, .work_phone = Me.phone, .SourceObject = Me}
             Case Is = GetType(TeldaRia.WorkersComp.MA.VocationalRehabilitation)
                 Return New TeldaRia.WorkersComp.MA.VocationalRehabilitation With {.name = Me.name, .address1 = Me.address1, .address2 = Me.address2, .city = Me.city, .state = Me.state, .stateFull = Me.stateFull, .zip = Me.zip, .phone = Me.phone}
-            Case Is = GetType(TeldaRia.WorkersComp.MA.ConsultationData)
+            Case Is = GetType(TeldaRia.ConsultationData)
                 ' ConsultationData receives the name only.
-                Return New TeldaRia.WorkersComp.MA.ConsultationData With {.name = Me.name}
+                Return New TeldaRia.ConsultationData With {.name = Me.name}
             Case Is = GetType(TeldaRia.Corporate.MA.Party)
                 Return New TeldaRia.Corporate.MA.Party With {.fullName = Me.name, .address1 = Me.address1, .address2 = Me.address2, .city = Me.city, .state = Me.state, .stateFull = Me.stateFull, .zip = Me.zip}
             Case Else

@@ -1,0 +1,28 @@
+Imports System.IO
+
+''' <summary>
+''' Each test gets a new .db3 database, made through TL2Database.CreateNewDatabase in a temp
+''' folder, opened as the library's one current database.
+''' </summary>
+Public MustInherit Class TempDatabase
+    Implements IDisposable
+
+    Protected ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "teldaria-" & Guid.NewGuid.ToString("N"))
+    Protected ReadOnly DatabasePath As String
+
+    Protected Sub New()
+        Directory.CreateDirectory(Folder)
+        DatabasePath = Path.Combine(Folder, "branobex.db3")
+        TL2Database.CreateNewDatabase(DatabasePath)
+        TL2Database.OpenDatabase(DatabasePath)
+        TL2Database.OpenDatabase()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        TL2Database.ForceCloseDatabase()
+        Try
+            Directory.Delete(Folder, True)
+        Catch ex As IOException
+        End Try
+    End Sub
+End Class
