@@ -1,0 +1,68 @@
+Imports Xunit
+
+Public Class AreaTests
+    Inherits TempDatabase
+
+    <Fact>
+    Public Sub Divorce_PartyChildOpposingCounsel()
+        RoundTrip(New Divorce.Common.Party, Function(id) Divorce.Common.Party.GetParty(CStr(id)))
+        RoundTrip(New Divorce.Common.OpposingCounsel, Function(id) Divorce.Common.OpposingCounsel.GetOpposingCounsel(CStr(id)))
+        RoundTrip(New Divorce.Common.Child With {.caseReference = 3}, Function(id) If(Divorce.Common.Child.GetChildren(3).Cast(Of Divorce.Common.Child).FirstOrDefault(Function(c) c.id = CLng(id)), New Divorce.Common.Child))
+    End Sub
+
+    <Fact>
+    Public Sub Criminal_PersonAttorney()
+        RoundTrip(New Criminal.MA.Person, Function(id) Criminal.MA.Person.GetPerson(CStr(id)))
+        RoundTrip(New Criminal.MA.Attorney, Function(id) Criminal.MA.Attorney.GetAttorney(CStr(id)))
+    End Sub
+
+    <Fact>
+    Public Sub GenLit_PersonAttorney()
+        RoundTrip(New GenLit.MA.Person, Function(id) GenLit.MA.Person.GetPerson(CStr(id)))
+        RoundTrip(New GenLit.MA.Attorney, Function(id) GenLit.MA.Attorney.GetAttorney(CStr(id)))
+    End Sub
+
+    <Fact>
+    Public Sub PersonalInjury_PersonAttorney()
+        RoundTrip(New PersonalInjury.MA.Person, Function(id) PersonalInjury.MA.Person.GetPerson(CStr(id)))
+        RoundTrip(New PersonalInjury.MA.Attorney, Function(id) PersonalInjury.MA.Attorney.GetAttorney(CStr(id)))
+    End Sub
+
+    <Fact>
+    Public Sub Probate_PersonAttorneyCaseFileNumber()
+        RoundTrip(New Probate.Common.Person, Function(id) Probate.Common.Person.GetPerson(CStr(id)))
+        RoundTrip(New Probate.Common.Attorney, Function(id) Probate.Common.Attorney.GetAttorney(CStr(id)))
+        RoundTrip(New Probate.RI.CaseFileNumber, Function(id) Probate.RI.CaseFileNumber.GetCaseFileNumber(CStr(id)))
+    End Sub
+
+    <Fact>
+    Public Sub RealEstate_PersonAttorneyDeedProperty()
+        RoundTrip(New RealEstate.Common.Person, Function(id) RealEstate.Common.Person.GetPerson(CStr(id)))
+        RoundTrip(New RealEstate.Common.Attorney, Function(id) RealEstate.Common.Attorney.GetAttorney(CStr(id)))
+        RoundTrip(New RealEstate.Common.PropertyInfo, Function(id) RealEstate.Common.PropertyInfo.GetProperty(CStr(id)))
+    End Sub
+
+    <Fact>
+    Public Sub WorkersComp_Records()
+        RoundTrip(New WorkersComp.MA.Employee, Function(id) WorkersComp.MA.Employee.GetPerson(CStr(id)))
+        RoundTrip(New WorkersComp.MA.Employer, Function(id) WorkersComp.MA.Employer.GetPerson(CStr(id)))
+        RoundTrip(New WorkersComp.MA.Insurer, Function(id) WorkersComp.MA.Insurer.GetInsurer(CStr(id)))
+        RoundTrip(New WorkersComp.MA.ThirdParty, Function(id) WorkersComp.MA.ThirdParty.GetParty(CStr(id)))
+        RoundTrip(New WorkersComp.MA.ThirdPartyInsurer, Function(id) WorkersComp.MA.ThirdPartyInsurer.GetInsurer(CStr(id)))
+        RoundTrip(New WorkersComp.MA.Injury, Function(id) WorkersComp.MA.Injury.GetInjury(CStr(id)))
+        RoundTrip(New WorkersComp.MA.MedicalTreatment, Function(id) WorkersComp.MA.MedicalTreatment.GetMedicalTreatment(CStr(id)))
+        RoundTrip(New WorkersComp.MA.VocationalRehabilitation, Function(id) WorkersComp.MA.VocationalRehabilitation.GetVRInfo(CStr(id)))
+        RoundTrip(New WorkersComp.MA.DIA, Function(id) WorkersComp.MA.DIA.GetDIA(CStr(id)))
+    End Sub
+
+    <Fact>
+    Public Sub Corporate_CorporationParty()
+        RoundTrip(New Corporate.MA.Corporation, Function(id) Corporate.MA.Corporation.GetCorporation(CStr(id)))
+        RoundTrip(New Corporate.MA.Party, Function(id) Corporate.MA.Party.GetParty(CStr(id)))
+    End Sub
+
+    <Fact>
+    Public Sub Cases()
+        RoundTrip(New TLCase With {.active = True}, Function(id) TLCase.GetCase(CLng(id)), "index")
+    End Sub
+End Class
