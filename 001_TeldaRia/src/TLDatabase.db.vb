@@ -60,6 +60,8 @@ Public Module TL2Database
                 ' unchanged.
                 CommandText = CommandText.Replace("Counter CONSTRAINT [PrimaryKey] PRIMARY KEY", _
                                                   "INTEGER NOT NULL PRIMARY KEY")
+                ' Access's LEN() is SQLite's LENGTH().
+                CommandText = CommandText.Replace("LEN(", "LENGTH(")
                 ' Replace MEMO/Text data types with the SQLite equivalent (SQLite uses text for this)
                 If CommandText.StartsWith("ALTER TABLE", StringComparison.CurrentCultureIgnoreCase) Or _
                     CommandText.StartsWith("CREATE TABLE", StringComparison.CurrentCultureIgnoreCase) Then

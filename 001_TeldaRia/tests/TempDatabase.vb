@@ -26,3 +26,20 @@ Public MustInherit Class TempDatabase
         End Try
     End Sub
 End Class
+
+''' <summary>
+''' Rows that only the product's main program writes (the firm's own attorneys) are put in with
+''' plain SQL on a connection of the test's own.
+''' </summary>
+Public Module TestRows
+    Public Sub AddFirmAttorney(ByVal databasePath As String, ByVal fullName As String, ByVal email As String)
+        Using conn As New System.Data.SQLite.SQLiteConnection("Data Source=" & databasePath)
+            conn.Open()
+            Using cmd As New System.Data.SQLite.SQLiteCommand("INSERT INTO AttorneyInfo (FullName, email) VALUES (@name, @email)", conn)
+                cmd.Parameters.AddWithValue("@name", fullName)
+                cmd.Parameters.AddWithValue("@email", email)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+End Module
