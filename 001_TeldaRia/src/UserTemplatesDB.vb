@@ -237,7 +237,7 @@ Public Class UserTemplatesDB
         Dim userTemplatesToImportList As New ArrayList
 
         Dim templatesdbFileName As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-        templatesdbFileName = IO.Path.Combine(templatesdbFileName, "Sample Vendor Inc")
+        templatesdbFileName = IO.Path.Combine(templatesdbFileName, "Promethean Software Corporation")
         templatesdbFileName = IO.Path.Combine(templatesdbFileName, "BranoBex")
         ' This folder name is part of the file path; changing it points at a different file, which
         ' would be created anew and import the old templates again.

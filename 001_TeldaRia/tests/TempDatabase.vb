@@ -18,7 +18,11 @@ Public MustInherit Class TempDatabase
         TL2Database.OpenDatabase()
     End Sub
 
+    Protected Overridable Sub Finish()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
+        Finish()
         TL2Database.ForceCloseDatabase()
         Try
             Directory.Delete(Folder, True)
