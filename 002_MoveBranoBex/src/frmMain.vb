@@ -912,10 +912,12 @@ Public Class frmMain
     'Now we reset the Alternate Case Folder settings for each case in the database,
     'since they've just been restored to their "original" location according to the database.
 
-    Dim myDBConnection As OleDbConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & My.Computer.FileSystem.CombinePath(myTLPath, "branobex.mdb") & _
-                                                                ";User Id=admin;Password=;")
+    Dim myDBConnection As OleDbConnection
 
     Try
+      ' Made inside the Try: where no OLE DB provider exists (Mono) the constructor itself throws.
+      myDBConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & My.Computer.FileSystem.CombinePath(myTLPath, "branobex.mdb") & _
+                                                                ";User Id=admin;Password=;")
       myDBConnection.Open()
     Catch ex As Exception
       DevExpress.XtraEditors.XtraMessageBox.Show("The Migration Wizard could not open your migrated BranoBex database - BranoBex may not work properly." & vbCrLf & _

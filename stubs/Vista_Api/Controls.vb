@@ -4,7 +4,7 @@
 Imports System.ComponentModel
 
 ''' <summary>
-''' A button showing its caption with the description on the line below.
+''' A button showing its caption with the description drawn below it.
 ''' </summary>
 Public Class CommandLink
     Inherits Button
@@ -13,7 +13,8 @@ Public Class CommandLink
     Private m_description As String = String.Empty
 
     Public Sub New()
-        TextAlign = Drawing.ContentAlignment.MiddleLeft
+        TextAlign = Drawing.ContentAlignment.TopLeft
+        Padding = New Padding(8, 10, 8, 8)
     End Sub
 
     <Browsable(True), DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)>
@@ -23,7 +24,7 @@ Public Class CommandLink
         End Get
         Set(ByVal value As String)
             m_caption = value
-            ShowCaption()
+            MyBase.Text = value
         End Set
     End Property
 
@@ -33,12 +34,15 @@ Public Class CommandLink
         End Get
         Set(ByVal value As String)
             m_description = value
-            ShowCaption()
+            Invalidate()
         End Set
     End Property
 
-    Private Sub ShowCaption()
-        MyBase.Text = If(String.IsNullOrEmpty(m_description), m_caption, m_caption & Environment.NewLine & m_description)
+    Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+        MyBase.OnPaint(e)
+        Dim top As Integer = Padding.Top + Font.Height + 6
+        Dim area As New Drawing.Rectangle(Padding.Left, top, Width - Padding.Horizontal, Height - top - Padding.Bottom)
+        TextRenderer.DrawText(e.Graphics, m_description, Font, area, Drawing.SystemColors.GrayText, TextFormatFlags.WordBreak Or TextFormatFlags.Left Or TextFormatFlags.Top)
     End Sub
 End Class
 
