@@ -37,6 +37,9 @@ Namespace My
             ' keep running.
             If returnValue = Windows.Forms.DialogResult.Abort Or returnValue = Windows.Forms.DialogResult.Cancel Then
                 System.Windows.Forms.Application.Exit()
+            Else
+                ' The application base ends the program after this handler unless told not to.
+                e.ExitApplication = False
             End If
         End Sub
     End Class

@@ -102,6 +102,8 @@ Public Class Steps
                 Dim buttons = CType(box.GetType.GetField("buttons", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(box), Button())
                 Dim target = buttons.First(Function(b) b IsNot Nothing AndAlso String.Equals(b.Text.Replace("&", ""), arg, StringComparison.OrdinalIgnoreCase))
                 box.BeginInvoke(New MethodInvoker(AddressOf target.PerformClick))
+                WaitUntil(Function() Not Application.OpenForms.Cast(Of Form).Contains(box))
+                Thread.Sleep(300)
             Case "form"
                 Dim form = WaitFor(Function(f) f.Name = arg AndAlso f.Visible)
                 Thread.Sleep(300)
