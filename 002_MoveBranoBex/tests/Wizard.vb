@@ -50,7 +50,8 @@ Public Class Wizard
                 End Try
                 Throw New TimeoutException(program & " did not finish")
             End If
-            Return output.Result & errors.Result
+            ' What the robot saw is on standard output; standard error holds Mono's and X's own notes.
+            Return output.Result
         End Using
     End Function
 
