@@ -67,7 +67,12 @@ Public Class Wizard
     ''' Runs the wizard through the robot's steps and returns what the robot saw.
     ''' </summary>
     Public Function Steps(ByVal ParamArray robotSteps As String()) As String
-        Return Run("WizardRobot.exe", robotSteps)
+        Dim seen As String = Run("WizardRobot.exe", robotSteps)
+        ' What follows the program's end ("exit N") is the robot process shutting down, where Mono
+        ' now and then prints a crash report of its own.
+        Dim ending As Integer = seen.IndexOf(vbLf & "exit ")
+        If ending >= 0 AndAlso seen.IndexOf(vbLf, ending + 1) > 0 Then seen = seen.Substring(0, seen.IndexOf(vbLf, ending + 1) + 1)
+        Return seen
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
