@@ -7,7 +7,7 @@ Public Class AreaTests
     Public Sub Divorce_PartyChildOpposingCounsel()
         RoundTrip(New Divorce.Common.Party, Function(id) Divorce.Common.Party.GetParty(CStr(id)))
         RoundTrip(New Divorce.Common.OpposingCounsel, Function(id) Divorce.Common.OpposingCounsel.GetOpposingCounsel(CStr(id)))
-        RoundTrip(New Divorce.Common.Child With {.caseReference = 3}, Function(id) If(Divorce.Common.Child.GetChildren(3).Cast(Of Divorce.Common.Child).FirstOrDefault(Function(c) c.id = CLng(id)), New Divorce.Common.Child))
+        RoundTrip(New Divorce.Common.Child With {.caseReference = 3}, Function(id) If(Divorce.Common.Child.GetChildren().Cast(Of Divorce.Common.Child).FirstOrDefault(Function(c) c.id = CLng(id)), New Divorce.Common.Child))
     End Sub
 
     <Fact>

@@ -14,7 +14,7 @@ Public Class ConversionTests
         Dim child = CType(common.ConvertTo(GetType(Divorce.Common.Child)), Divorce.Common.Child)
         child.caseReference = 7
         child.Save()
-        Dim stored = CType(Divorce.Common.Child.GetChildren(7)(0), Divorce.Common.Child)
+        Dim stored = Divorce.Common.Child.GetChildren().Cast(Of Divorce.Common.Child).Single(Function(c) c.caseReference = 7)
         Assert.Equal("Ann Lee", stored.fullName)
         Assert.Equal("123-45-6789", stored.ssn)
 

@@ -205,14 +205,6 @@ Public Class Child
         End Set
     End Property
 
-    Public Overrides Function GetHashCode() As Integer
-        Return Me.id.GetHashCode Xor Me.fullName.GetHashCode
-    End Function
-
-    Public Overrides Function ToString() As String
-        Return fullName
-    End Function
-
     Public Sub Delete() Implements ICommonDB.Delete
         dbConnect()
         Using theScope As New Transactions.TransactionScope
@@ -382,21 +374,10 @@ Public Class Child
     ''' The children of every case.
     ''' </summary>
     Public Shared Function GetChildren() As ArrayList
-        Return ReadChildren("SELECT * FROM [ChildInfo]")
-    End Function
-
-    ''' <summary>
-    ''' The children of one case.
-    ''' </summary>
-    Public Shared Function GetChildren(ByVal theCaseID As Long) As ArrayList
-        Return ReadChildren("SELECT * FROM [ChildInfo] WHERE CaseReference=" & theCaseID)
-    End Function
-
-    Private Shared Function ReadChildren(ByVal theQuery As String) As ArrayList
         Dim Children As New ArrayList
         dbConnect()
         If TL2Database.ConnectionState = System.Data.ConnectionState.Open Then
-            Using clsComm As DbCommand = NewCommand(theQuery)
+            Using clsComm As DbCommand = NewCommand("SELECT * FROM [ChildInfo]")
                 Try
                     Using clsReader As DbDataReader = clsComm.ExecuteReader
                         Do While clsReader.Read
