@@ -67,6 +67,8 @@ Public Class Steps
             Case "click"
                 Dim b = CType(FindControl(MainForm, arg), ButtonBase)
                 MainForm.BeginInvoke(New MethodInvoker(AddressOf CType(b, Button).PerformClick))
+                ' Queued behind the click, so it returns once the click has been handled.
+                Sync(b.FindForm)
             Case "browse"
                 Dim parts = arg.Split(New Char() {"="c}, 2)
                 Dim editor = FindControl(MainForm, parts(0))
@@ -149,7 +151,10 @@ Public Class Steps
 
     Private ReadOnly Property MainForm As Form
         Get
-            Return WaitFor(Function(f) f.Name = "frmMain" AndAlso f.IsHandleCreated)
+            ' Shown and its handlers have run once a call through the form's queue comes back.
+            Dim form = WaitFor(Function(f) f.Name = "frmMain" AndAlso f.IsHandleCreated AndAlso f.Visible)
+            Sync(form)
+            Return form
         End Get
     End Property
 
@@ -159,6 +164,18 @@ Public Class Steps
             Return CType(wizard.Pages(wizard.SelectedPageIndex), Control)
         End Get
     End Property
+
+    ''' <summary>
+    ''' Returns once everything queued to the form before it has run; a form that has closed
+    ''' meanwhile has nothing left to run.
+    ''' </summary>
+    Private Shared Sub Sync(ByVal form As Form)
+        Try
+            form.Invoke(New MethodInvoker(Sub() Return))
+        Catch ex As InvalidOperationException
+        Catch ex As ObjectDisposedException
+        End Try
+    End Sub
 
     Private Shared Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
         Dim all As New List(Of Control)
