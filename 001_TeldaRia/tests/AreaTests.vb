@@ -33,6 +33,12 @@ Public Class AreaTests
         RoundTrip(New Probate.Common.Person, Function(id) Probate.Common.Person.GetPerson(CStr(id)))
         RoundTrip(New Probate.Common.Attorney, Function(id) Probate.Common.Attorney.GetAttorney(CStr(id)))
         RoundTrip(New Probate.RI.CaseFileNumber, Function(id) Probate.RI.CaseFileNumber.GetCaseFileNumber(CStr(id)))
+
+        ' An old misspelled party type is put right.
+        Dim heir As New Probate.Common.Person With {.firstName = "Hal", .pType = "Decedent's Heir"}
+        heir.Save()
+        TL2Database.FixProbateDecedentPTypes()
+        Assert.Equal("Decedent Heir", Probate.Common.Person.GetPerson(CStr(heir.id)).pType)
     End Sub
 
     <Fact>
