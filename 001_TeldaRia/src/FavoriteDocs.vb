@@ -91,9 +91,10 @@ Public Module FavoriteDocs
             Try
                 Using dataReader = command.ExecuteReader
                     If dataReader.HasRows = True Then
-                        ' The update is keyed on the document's own id, not on the matched row.
+                        dataReader.Read()
                         Using updateCmd = New SQLiteCommand(MakeUpdateQuery(theDocument), conn)
                             AddDocumentParameters(updateCmd, theDocument)
+                            updateCmd.Parameters("@id").Value = dataReader("id")
                             updateCmd.ExecuteNonQuery()
                         End Using
                     Else

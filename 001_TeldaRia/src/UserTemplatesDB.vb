@@ -54,11 +54,13 @@ Public Class UserTemplatesDB
                 ' passes through unchanged.
                 CommandText = CommandText.Replace("COUNTER CONSTRAINT pKeyID PRIMARY KEY", "INTEGER NOT NULL PRIMARY KEY")
                 CommandText = CommandText.Replace("Counter CONSTRAINT [PrimaryKey] PRIMARY KEY", "INTEGER NOT NULL PRIMARY KEY")
-                CommandText = CommandText.Replace("MEMO", "TEXT")
-                ' This runs after MEMO becomes TEXT, and Replace is case-sensitive, so that
-                ' uppercase TEXT stays; only lowercase "text" is rewritten, wherever it appears in
-                ' the command, even inside a name or a quoted value.
-                CommandText = CommandText.Replace("text", "nvarchar")
+                If CommandText.StartsWith("ALTER TABLE", StringComparison.CurrentCultureIgnoreCase) Or _
+                    CommandText.StartsWith("CREATE TABLE", StringComparison.CurrentCultureIgnoreCase) Then
+                    CommandText = CommandText.Replace("MEMO", "TEXT")
+                    ' This runs after MEMO becomes TEXT, and Replace is case-sensitive, so that
+                    ' uppercase TEXT stays; only lowercase "text" in a table definition is rewritten.
+                    CommandText = CommandText.Replace("text", "nvarchar")
+                End If
 
             ' Access syntax is used as written.
             Case "System.Data.OleDb"

@@ -36,9 +36,11 @@ Public Class PerUserDocumentTests
 
     Private ReadOnly configHome As String = Path.Combine(Folder, "config")
     Private ReadOnly oldConfigHome As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+    ' The product's own per-user folder of user templates, which the installed program makes.
+    Private ReadOnly userFolder As String = Path.Combine(configHome, "Promethean Software Corporation", "BranoBex", "2.8.0.0")
 
     Public Sub New()
-        Directory.CreateDirectory(configHome)
+        Directory.CreateDirectory(userFolder)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", configHome)
     End Sub
 
@@ -48,9 +50,6 @@ Public Class PerUserDocumentTests
 
     <Fact>
     Public Sub UserTemplates_AreCreatedOnFirstUse_ImportingTheOldOnes()
-        ' The product's own per-user folder, which the installed program makes.
-        Dim userFolder = Path.Combine(configHome, "Promethean Software Corporation", "BranoBex", "2.8.0.0")
-        Directory.CreateDirectory(userFolder)
         Using conn As New System.Data.SQLite.SQLiteConnection("Data Source=" & DatabasePath)
             conn.Open()
             Using cmd As New System.Data.SQLite.SQLiteCommand("INSERT INTO UserTemplates (State, AOP, FormType, DocumentFileName, FileType, pc, Message, showMessage) VALUES ('MA', 'Probate', 'Wills', 'Old Will', 'doc', 0, 'Read me', 0)", conn)
@@ -58,6 +57,8 @@ Public Class PerUserDocumentTests
             End Using
         End Using
 
+        ' Each test opens the user templates of its own folder; the library keeps one connection.
+        UserTemplatesDB.OpenDatabase()
         Dim imported = UserTemplate.GetDocuments().Cast(Of UserTemplate).ToList
         Assert.Equal({"Old Will"}, imported.Select(Function(t) t.documentFileName).ToArray)
         Assert.True(File.Exists(Path.Combine(userFolder, "usertemplates.sqlite")))
@@ -76,6 +77,16 @@ Public Class PerUserDocumentTests
     End Sub
 
     <Fact>
+    Public Sub UserTemplates_KeepLowercaseTextInTheirValues()
+        UserTemplatesDB.OpenDatabase()
+        Dim letter As New UserTemplate With {.state = "MA", .aop = "Divorce", .formType = "Context letter", .documentFileName = "Contract text", .fileType = "docx", .message = "see the text first"}
+        letter.Save()
+        For Each found As UserTemplate In {UserTemplate.GetDocument(letter.id), UserTemplate.GetDocuments("MA")(0)}
+            Assert.Equal({"Context letter", "Contract text", "see the text first"}, {found.formType, found.documentFileName, found.message})
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Favorites_AddCountListRemove()
         Dim will As New Document With {.state = "MA", .aop = "Probate", .formType = "Wills", .documentFileName = "Simple Will", .fileType = "docx"}
         FavoriteDocs.SaveToFavorites(will)
@@ -86,6 +97,16 @@ Public Class PerUserDocumentTests
         Assert.Equal({"Simple Will"}, FavoriteDocs.GetFavorites("MA", "").Cast(Of Document).Select(Function(d) d.documentFileName).ToArray)
         FavoriteDocs.RemoveFromFavorites(will)
         Assert.Equal(1, FavoriteDocs.GetFavoritesCount())
+    End Sub
+
+    <Fact>
+    Public Sub Favorites_SavingAgain_UpdatesTheMatchedFavoriteOnly()
+        FavoriteDocs.SaveToFavorites(New Document With {.state = "MA", .aop = "Divorce", .documentFileName = "Complaint", .fileType = "docx", .message = "first"})
+        FavoriteDocs.SaveToFavorites(New Document With {.state = "MA", .aop = "Divorce", .documentFileName = "Motion to Modify", .fileType = "docx", .message = "second"})
+        Dim complaintId = FavoriteDocs.GetFavorites("MA", "").Cast(Of Document).Single(Function(d) d.documentFileName = "Complaint").id
+        ' The same document as loaded from the main database, whose id there is the first favourite's.
+        FavoriteDocs.SaveToFavorites(New Document With {.id = complaintId, .state = "MA", .aop = "Divorce", .documentFileName = "Motion to Modify", .fileType = "docx", .message = "changed"})
+        Assert.Equal({"Complaint first", "Motion to Modify changed"}, FavoriteDocs.GetFavorites("MA", "").Cast(Of Document).Select(Function(d) d.documentFileName & " " & d.message).OrderBy(Function(s) s).ToArray)
     End Sub
 
     <Fact>
