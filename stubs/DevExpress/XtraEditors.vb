@@ -32,7 +32,8 @@ Namespace DevExpress.XtraEditors
 
     ''' <summary>
     ''' A label that takes its font and vertical alignment from Appearance. With AutoSizeMode
-    ''' Vertical it keeps its width and grows to fit the wrapped text.
+    ''' Vertical it keeps its width and grows to fit the wrapped text; in the default and
+    ''' Horizontal modes it fits its size to the text on one line; with None it keeps its size.
     ''' </summary>
     Public Class LabelControl
         Inherits Label
@@ -79,9 +80,18 @@ Namespace DevExpress.XtraEditors
         End Sub
 
         Private Sub FitHeight()
-            If m_autoSizeMode <> LabelAutoSizeMode.Vertical OrElse Width <= 0 Then Return
-            Dim needed As Integer = TextRenderer.MeasureText(Text, Font, New Size(Width, Integer.MaxValue), TextFormatFlags.WordBreak).Height
-            If needed > 0 AndAlso needed <> Height Then Height = needed
+            Select Case m_autoSizeMode
+                Case LabelAutoSizeMode.Vertical
+                    If Width <= 0 Then Return
+                    Dim needed As Integer = TextRenderer.MeasureText(Text, Font, New Size(Width, Integer.MaxValue), TextFormatFlags.WordBreak).Height
+                    If needed > 0 AndAlso needed <> Height Then Height = needed
+                Case LabelAutoSizeMode.Default, LabelAutoSizeMode.Horizontal
+                    Dim needed As Size = TextRenderer.MeasureText(Text, Font)
+                    ' A label anchored on the right only keeps its right edge, so a wider text
+                    ' grows to the left and stays on the page.
+                    If (Anchor And (AnchorStyles.Left Or AnchorStyles.Right)) = AnchorStyles.Right Then Left -= needed.Width - Width
+                    If needed <> Size Then Size = needed
+            End Select
         End Sub
     End Class
 
