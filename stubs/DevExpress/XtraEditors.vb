@@ -52,7 +52,7 @@ Namespace DevExpress.XtraEditors
             End Get
             Set(ByVal value As LabelAutoSizeMode)
                 m_autoSizeMode = value
-                FitHeight()
+                FitToText()
             End Set
         End Property
 
@@ -66,20 +66,20 @@ Namespace DevExpress.XtraEditors
                 Case Else
                     TextAlign = ContentAlignment.TopLeft
             End Select
-            FitHeight()
+            FitToText()
         End Sub
 
         Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
             MyBase.OnTextChanged(e)
-            FitHeight()
+            FitToText()
         End Sub
 
         Protected Overrides Sub OnSizeChanged(ByVal e As EventArgs)
             MyBase.OnSizeChanged(e)
-            FitHeight()
+            FitToText()
         End Sub
 
-        Private Sub FitHeight()
+        Private Sub FitToText()
             Select Case m_autoSizeMode
                 Case LabelAutoSizeMode.Vertical
                     If Width <= 0 Then Return
