@@ -62,6 +62,7 @@ Public Class ConsultationData
 			Else
 				result = False
 			End If
+			If Not result Then Return False
 
 		Next
 
