@@ -437,12 +437,16 @@ Namespace Corporate.MA
                 If Not String.IsNullOrEmpty(state) Then
                     If Not String.IsNullOrEmpty(city) Then
                         s.Append(", ")
+                    ElseIf s.Length > 0 Then
+                        s.Append(Chr(11))
                     End If
                     s.Append(state)
                 End If
                 If Not String.IsNullOrEmpty(zip) Then
                     If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then
                         s.Append(" ")
+                    ElseIf s.Length > 0 Then
+                        s.Append(Chr(11))
                     End If
                     s.Append(zip)
                 End If
@@ -473,12 +477,16 @@ Namespace Corporate.MA
                 If Not String.IsNullOrEmpty(contactState) Then
                     If Not String.IsNullOrEmpty(contactCity) Then
                         s.Append(", ")
+                    ElseIf s.Length > 0 Then
+                        s.Append(Chr(11))
                     End If
                     s.Append(contactState)
                 End If
                 If Not String.IsNullOrEmpty(contactZip) Then
                     If Not String.IsNullOrEmpty(contactCity) Or Not String.IsNullOrEmpty(contactState) Then
                         s.Append(" ")
+                    ElseIf s.Length > 0 Then
+                        s.Append(Chr(11))
                     End If
                     s.Append(contactZip)
                 End If
