@@ -481,6 +481,8 @@ Public Class Party
                 ' The state joins the city with ", " only when a city is present.
                 If Not String.IsNullOrEmpty(Me.city) Then
                     theString.Append(", ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
                 End If
                 theString.Append(Me.state)
             End If
@@ -488,6 +490,8 @@ Public Class Party
             If Not String.IsNullOrEmpty(Me.zip) Then
                 If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then
                     theString.Append(" ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
                 End If
                 theString.Append(Me.zip)
             End If
@@ -521,6 +525,8 @@ Public Class Party
             If Not String.IsNullOrEmpty(Me.POstate) Then
                 If Not String.IsNullOrEmpty(Me.POcity) Then
                     theString.Append(", ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
                 End If
                 theString.Append(Me.POstate)
             End If
@@ -528,6 +534,8 @@ Public Class Party
             If Not String.IsNullOrEmpty(Me.POzip) Then
                 If Not String.IsNullOrEmpty(Me.POcity) Or Not String.IsNullOrEmpty(Me.POstate) Then
                     theString.Append(" ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
                 End If
                 theString.Append(Me.POzip)
             End If
@@ -637,6 +645,9 @@ Public Class Party
                     propsAreEqual = True
                 Else
                     propsAreEqual = False
+                End If
+                If Not propsAreEqual Then
+                    Return False
                 End If
             Next
             Return propsAreEqual
@@ -1157,7 +1168,7 @@ Public Class Party
         ' the result is the blank default with id 0.
         Dim loadedParty As Party = New Party
 
-        If Not IsNumeric(theID) Or theID.Length = 0 Then
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then
 
             Return loadedParty
         End If
