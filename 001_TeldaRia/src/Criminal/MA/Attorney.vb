@@ -391,6 +391,8 @@ Public Class Attorney
 			If Not String.IsNullOrEmpty(state) Then
 				If Not String.IsNullOrEmpty(city) Then
 					theRet.Append(", ")
+				ElseIf theRet.Length > 0 Then
+					theRet.Append(Chr(11))
 				End If
 				theRet.Append(state)
 			End If
@@ -433,6 +435,8 @@ Public Class Attorney
 			If Not String.IsNullOrEmpty(state) Then
 				If Not String.IsNullOrEmpty(city) Then
 					theRet.Append(", ")
+				ElseIf theRet.Length > 0 Then
+					theRet.Append(Chr(11))
 				End If
 				theRet.Append(state)
 			End If
@@ -638,6 +642,7 @@ Public Class Attorney
 				End If	' IsNew	
 				theTransaction.Complete()
 			End Using	' dbTransaction
+			Me.hasChanged = False
 		End If	' dbConnect
 		dbDisconnect()
 	End Sub
@@ -669,6 +674,7 @@ Public Class Attorney
 				End Using	'theCommand
 				theTransaction.Complete()
 			End Using	' dbTransaction
+			Me.hasChanged = False
 		End If	' dbConnect
 		dbDisconnect()
 	End Sub
@@ -865,7 +871,7 @@ Public Class Attorney
 	End Function
 	''' <summary>
 	''' Values are assigned through the property setters. A freshly loaded record has therefore
-	''' already raised PropertyChanged for each non-null column and reports hasChanged True.
+	''' already raised PropertyChanged for each non-null column; hasChanged is then reset to False.
 	''' </summary>
 	Private Shared Function LoadData(ByRef theData As System.Data.Common.DbDataReader) As Attorney
 		Dim tm As New Attorney
@@ -938,6 +944,7 @@ Public Class Attorney
 				.title = theData("title")
 			End If
 		End With
+		tm.hasChanged = False
 		Return tm
 	End Function
 	''' <summary>
