@@ -977,11 +977,11 @@ Public Class Person
                 tmp.Append(city)
             End If
             If Not String.IsNullOrEmpty(state) Then
-                If Not String.IsNullOrEmpty(city) Then tmp.Append(", ")
+                If Not String.IsNullOrEmpty(city) Then tmp.Append(", ") Else If tmp.Length > 0 Then tmp.Append(vbVerticalTab)
                 tmp.Append(state)
             End If
             If Not String.IsNullOrEmpty(zip) Then
-                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then tmp.Append(" ")
+                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then tmp.Append(" ") Else If tmp.Length > 0 Then tmp.Append(vbVerticalTab)
                 tmp.Append(zip)
             End If
             Return tmp.ToString
