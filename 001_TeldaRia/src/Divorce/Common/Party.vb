@@ -493,11 +493,12 @@ Public Class Party
     Public ReadOnly Property age() As String
         Get
             If IsDate(dob) Then
-                ' Counts whole 365-day periods, not birthdays. Twenty years span 7305 days when
-                ' they hold five leap days, so at 7300 days, five days before the twentieth
-                ' birthday, 7300/365 already gives 20. A future dob gives a negative quotient that
-                ' Fix truncates toward zero, for example -0.5 becomes 0.
-                Return CStr(Fix(DateDiff(DateInterval.Day, CDate(dob), Date.Today) / 365))
+                ' Counts birthdays passed, so leap days do not shift the result. A future dob
+                ' gives 0 or a negative count of years.
+                Dim birth As Date = CDate(dob)
+                Dim years As Integer = Date.Today.Year - birth.Year
+                If years > 0 AndAlso birth.AddYears(years) > Date.Today Then years -= 1
+                Return CStr(years)
             Else : Return String.Empty
             End If
         End Get
@@ -693,11 +694,19 @@ Public Class Party
                 tempString.Append(city)
             End If
             If Not String.IsNullOrEmpty(state) Then
-                If Not String.IsNullOrEmpty(city) Then tempString.Append(", ")
+                If Not String.IsNullOrEmpty(city) Then
+                    tempString.Append(", ")
+                ElseIf tempString.Length > 0 Then
+                    tempString.Append(Chr(11))
+                End If
                 tempString.Append(state)
             End If
             If Not String.IsNullOrEmpty(zip) Then
-                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then tempString.Append(" ")
+                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then
+                    tempString.Append(" ")
+                ElseIf tempString.Length > 0 Then
+                    tempString.Append(Chr(11))
+                End If
                 tempString.Append(zip)
             End If
             Return tempString.ToString
@@ -719,11 +728,19 @@ Public Class Party
                 tempString.Append(employerCity)
             End If
             If Not String.IsNullOrEmpty(employerState) Then
-                If Not String.IsNullOrEmpty(employerCity) Then tempString.Append(", ")
+                If Not String.IsNullOrEmpty(employerCity) Then
+                    tempString.Append(", ")
+                ElseIf tempString.Length > 0 Then
+                    tempString.Append(Chr(11))
+                End If
                 tempString.Append(employerState)
             End If
             If Not String.IsNullOrEmpty(employerZip) Then
-                If Not String.IsNullOrEmpty(employerCity) Or Not String.IsNullOrEmpty(employerState) Then tempString.Append(" ")
+                If Not String.IsNullOrEmpty(employerCity) Or Not String.IsNullOrEmpty(employerState) Then
+                    tempString.Append(" ")
+                ElseIf tempString.Length > 0 Then
+                    tempString.Append(Chr(11))
+                End If
                 tempString.Append(employerZip)
             End If
             Return tempString.ToString
