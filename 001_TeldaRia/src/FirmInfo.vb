@@ -274,6 +274,7 @@ Public Class FirmInfo
             Else
                 equal = False
             End If
+            If Not equal Then Exit For
         Next
 
         Return equal
@@ -340,6 +341,7 @@ Public Class FirmInfo
                 ' uncompleted, so its disposal rolls the transaction back.
                 trans.Complete()
             End Using
+            Me.hasChanged = False
         End If
         dbDisconnect()
     End Sub
@@ -420,6 +422,7 @@ Public Class FirmInfo
             If Not IsDBNull(theData("fax")) Then .fax = CStr(theData("fax"))
             If Not IsDBNull(theData("taxID")) Then .taxID = CStr(theData("taxID"))
             If Not IsDBNull(theData("webpage")) Then .webpage = CStr(theData("webpage"))
+            .hasChanged = False
         End With
         Return out
     End Function
