@@ -234,11 +234,19 @@ Public Class Attorney
                 theString.Append(Me.city)
             End If
             If Not String.IsNullOrEmpty(Me.state) Then
-                If Not String.IsNullOrEmpty(Me.city) Then theString.Append(", ")
+                If Not String.IsNullOrEmpty(Me.city) Then
+                    theString.Append(", ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
+                End If
                 theString.Append(Me.state)
             End If
             If Not String.IsNullOrEmpty(Me.zip) Then
-                If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then theString.Append(" ")
+                If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then
+                    theString.Append(" ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
+                End If
                 theString.Append(Me.zip)
             End If
             Return theString.ToString
@@ -265,11 +273,19 @@ Public Class Attorney
                 theString.Append(Me.city)
             End If
             If Not String.IsNullOrEmpty(Me.state) Then
-                If Not String.IsNullOrEmpty(Me.city) Then theString.Append(", ")
+                If Not String.IsNullOrEmpty(Me.city) Then
+                    theString.Append(", ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
+                End If
                 theString.Append(Me.state)
             End If
             If Not String.IsNullOrEmpty(Me.zip) Then
-                If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then theString.Append(" ")
+                If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then
+                    theString.Append(" ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
+                End If
                 theString.Append(Me.zip)
             End If
             If Not String.IsNullOrEmpty(Me.bboNum) Then
