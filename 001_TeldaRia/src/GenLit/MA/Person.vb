@@ -561,11 +561,19 @@ Namespace GenLit.MA
                     addressBuilder.Append(city)
                 End If
                 If Not String.IsNullOrEmpty(state) Then
-                    If Not String.IsNullOrEmpty(city) Then addressBuilder.Append(", ")
+                    If Not String.IsNullOrEmpty(city) Then
+                        addressBuilder.Append(", ")
+                    ElseIf addressBuilder.Length > 0 Then
+                        addressBuilder.Append(vbVerticalTab)
+                    End If
                     addressBuilder.Append(state)
                 End If
                 If Not String.IsNullOrEmpty(zip) Then
-                    If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then addressBuilder.Append(" ")
+                    If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then
+                        addressBuilder.Append(" ")
+                    ElseIf addressBuilder.Length > 0 Then
+                        addressBuilder.Append(vbVerticalTab)
+                    End If
                     addressBuilder.Append(zip)
                 End If
 
@@ -670,6 +678,7 @@ Namespace GenLit.MA
                 Else
                     tempEQ = False
                 End If
+                If Not tempEQ Then Exit For
             Next
 
             Return tempEQ
@@ -1276,7 +1285,7 @@ Namespace GenLit.MA
             Dim A As New Person
 
             ''First, abandon ship if the ID is not a number
-            If Not IsNumeric(theID) Or theID.Length = 0 Then Return A
+            If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return A
 
             TL2Database.dbConnect()
             If TL2Database.ConnectionState = ConnectionState.Open Then
