@@ -338,10 +338,12 @@ Namespace PersonalInjury.MA
 					theString.Append(Me.city)
 				End If
 				If Not String.IsNullOrEmpty(Me.state) Then
-					' The comma is added only after a city, so state and zip are appended directly
-					' when city is empty.
+					' The comma is added only after a city; without a city, state starts a new
+					' line.
 					If Not String.IsNullOrEmpty(Me.city) Then
 						theString.Append(", ")
+					ElseIf theString.Length > 0 Then
+						theString.Append(Constants.vbVerticalTab)
 					End If
 					theString.Append(Me.state)
 				End If
@@ -385,6 +387,8 @@ Namespace PersonalInjury.MA
 				If Not String.IsNullOrEmpty(Me.state) Then
 					If Not String.IsNullOrEmpty(Me.city) Then
 						theString.Append(", ")
+					ElseIf theString.Length > 0 Then
+						theString.Append(Constants.vbVerticalTab)
 					End If
 					theString.Append(Me.state)
 				End If
@@ -488,6 +492,7 @@ Namespace PersonalInjury.MA
 					Else
 						result = False
 					End If
+					If Not result Then Exit For
 				Next
 				Return result
 			End If
