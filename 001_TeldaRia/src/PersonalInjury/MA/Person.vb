@@ -480,15 +480,17 @@ Namespace PersonalInjury.MA
             End Set
         End Property
         ''' <summary>
-        ''' Age in whole years is the days since dob divided by 365, truncated. Leap days make it
-        ''' reach the next year early: 40 years less 5 days is about 14605 days, and 14605 / 365 =
-        ''' 40.01, so it shows 40. An empty or unparseable dob gives an empty string. IsDate and
+        ''' Age in whole years is the number of full years from dob to today; it goes up on the
+        ''' birthday anniversary. An empty or unparseable dob gives an empty string. IsDate and
         ''' CDate parse with the current culture.
         ''' </summary>
         Public ReadOnly Property age() As String
             Get
                 If IsDate(dob) Then
-                    Return CStr(Fix(DateDiff(DateInterval.Day, CDate(dob), DateTime.Today) / 365))
+                    Dim theDob As Date = CDate(dob).Date
+                    Dim theAge As Integer = DateTime.Today.Year - theDob.Year
+                    If theAge > 0 AndAlso theDob.AddYears(theAge) > DateTime.Today Then theAge -= 1
+                    Return CStr(theAge)
                 Else
                     Return String.Empty
                 End If
@@ -554,12 +556,16 @@ Namespace PersonalInjury.MA
                 If Not [String].IsNullOrEmpty(state) Then
                     If Not [String].IsNullOrEmpty(city) Then
                         flag.Append(", ")
+                    ElseIf flag.Length > 0 Then
+                        flag.Append(vbVerticalTab)
                     End If
                     flag.Append(state)
                 End If
                 If Not [String].IsNullOrEmpty(zip) Then
                     If Not [String].IsNullOrEmpty(city) Or Not [String].IsNullOrEmpty(state) Then
                         flag.Append(" ")
+                    ElseIf flag.Length > 0 Then
+                        flag.Append(vbVerticalTab)
                     End If
                     flag.Append(zip)
                 End If
@@ -659,6 +665,7 @@ Namespace PersonalInjury.MA
                 Else
                     allEqual = False
                 End If
+                If Not allEqual Then Return False
             Next
             Return allEqual
         End Function
