@@ -229,11 +229,19 @@ Public Class Attorney
             If Not String.IsNullOrEmpty(state) Then
                 ' The separator depends on city rather than on the buffer length, so that state
                 ' stays on the same line as city.
-                If Not String.IsNullOrEmpty(city) Then stAddress.Append(", ")
+                If Not String.IsNullOrEmpty(city) Then
+                    stAddress.Append(", ")
+                ElseIf stAddress.Length > 0 Then
+                    stAddress.Append(ControlChars.VerticalTab)
+                End If
                 stAddress.Append(state)
             End If
             If Not String.IsNullOrEmpty(zip) Then
-                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then stAddress.Append(" ")
+                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then
+                    stAddress.Append(" ")
+                ElseIf stAddress.Length > 0 Then
+                    stAddress.Append(ControlChars.VerticalTab)
+                End If
                 stAddress.Append(zip)
             End If
             Return stAddress.ToString
@@ -261,11 +269,19 @@ Public Class Attorney
                 stAddress.Append(city)
             End If
             If Not String.IsNullOrEmpty(state) Then
-                If Not String.IsNullOrEmpty(city) Then stAddress.Append(", ")
+                If Not String.IsNullOrEmpty(city) Then
+                    stAddress.Append(", ")
+                ElseIf stAddress.Length > 0 Then
+                    stAddress.Append(ControlChars.VerticalTab)
+                End If
                 stAddress.Append(state)
             End If
             If Not String.IsNullOrEmpty(zip) Then
-                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then stAddress.Append(" ")
+                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then
+                    stAddress.Append(" ")
+                ElseIf stAddress.Length > 0 Then
+                    stAddress.Append(ControlChars.VerticalTab)
+                End If
                 stAddress.Append(zip)
             End If
             If Not String.IsNullOrEmpty(bboNum) Then
@@ -358,6 +374,7 @@ Public Class Attorney
             Else
                 IsEqual = False
             End If
+            If Not IsEqual Then Exit For
         Next
         Return IsEqual
     End Function
