@@ -320,6 +320,7 @@ Public Class Person
             Return m_email
         End Get
         Set(value As String)
+            If m_email <> value Then hasChanged = True
             m_email = value
             NotifyPropertyChanged("email")
         End Set
@@ -456,32 +457,38 @@ Public Class Person
         End Set
     End Property
     ''' <summary>
-    ''' The day count from dob to today is divided by 365 and Fix truncates the result toward zero.
-    ''' For example, 3653 days gives 10.008, which becomes 10. A dob in the future gives a negative
+    ''' Whole years from dob to today, counted by calendar anniversaries and truncated toward zero.
+    ''' For example, one day short of the tenth birthday gives 9. A dob in the future gives a negative
     ''' count that truncates toward zero.
     ''' </summary>
     Public ReadOnly Property age() As String
         Get
             If IsDate(dob) Then
-                Return Fix(DateDiff(DateInterval.Day, CDate(dob), Date.Today) / 365)
+                Return WholeYears(CDate(dob), Date.Today)
             Else
                 Return String.Empty
             End If
         End Get
     End Property
     ''' <summary>
-    ''' Uses the same day-count rule as age, measured from dob to dod. Returns an empty string
+    ''' Uses the same whole-year rule as age, measured from dob to dod. Returns an empty string
     ''' unless both dates parse.
     ''' </summary>
     Public ReadOnly Property age_at_death() As String
         Get
             If IsDate(dod) And IsDate(dob) Then
-                Return Fix(DateDiff(DateInterval.Day, CDate(dob), CDate(dod)) / 365)
+                Return WholeYears(CDate(dob), CDate(dod))
             Else
                 Return String.Empty
             End If
         End Get
     End Property
+    Private Shared Function WholeYears(fromDate As Date, toDate As Date) As Integer
+        Dim years As Integer = toDate.Year - fromDate.Year
+        If years > 0 AndAlso fromDate.AddYears(years) > toDate Then years -= 1
+        If years < 0 AndAlso fromDate.AddYears(years) < toDate Then years += 1
+        Return years
+    End Function
     Public Property gender() As String
 
         Get
@@ -810,6 +817,7 @@ Public Class Person
                     res = False
                 End If
             End If
+            If Not res Then Exit For
         Next
         '   return the computed value
         Return res
