@@ -96,14 +96,14 @@ Public Class CaseFileNumber : Implements ICommonDB, INotifyPropertyChanged
       Else
         res = False
       End If
+      If Not res Then Exit For
     Next
     Return res
   End Function
 
   Public Overrides Function GetHashCode() As Integer
-    ' fileNum and cRef must both be set before hashing, because GetHashCode is called on each
-    ' string directly.
-    Return id.GetHashCode Xor fileNum.GetHashCode Xor cRef.GetHashCode
+    ' A missing fileNum or cRef hashes the same as an empty string.
+    Return id.GetHashCode Xor If(fileNum, "").GetHashCode Xor If(cRef, "").GetHashCode
   End Function
 
   Public Overrides Function ToString() As String
