@@ -165,6 +165,7 @@ Namespace RealEstate.Common
 								matched = False
 							End If
 						End If
+						If Not matched Then Exit For
 
 					Next pir
 					returnValue = matched
