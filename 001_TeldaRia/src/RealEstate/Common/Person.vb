@@ -505,9 +505,12 @@ Public Class Person
     Public ReadOnly Property age() As String
         Get
             If IsDate(dob) Then
-                ' Whole days since birth are divided by 365 and truncated with Fix. For example,
-                ' 10,000 days gives 27.39, returned as "27".
-                Return Fix(DateDiff(DateInterval.Day, CDate(dob), Date.Today) / 365)
+                ' Whole years since birth, one less when this year's birthday has not yet come.
+                ' For example, born 15 June 1990 and today 1 June 2018 gives "27".
+                Dim birth As Date = CDate(dob)
+                Dim years As Integer = Date.Today.Year - birth.Year
+                If years > 0 AndAlso birth.AddYears(years) > Date.Today Then years -= 1
+                Return years.ToString
             Else
                 Return String.Empty
             End If
