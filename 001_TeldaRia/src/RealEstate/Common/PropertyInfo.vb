@@ -338,13 +338,21 @@ Namespace RealEstate.Common
                 If Not String.IsNullOrEmpty(state) Then
                     ' In VB, comparing a String to Nothing is True for both Nothing and "", so ",
                     ' " is added only when city has text.
-                    If Not (city = Nothing) Then ret.Append(", ")
+                    If Not (city = Nothing) Then
+                        ret.Append(", ")
+                    ElseIf ret.Length > 0 Then
+                        ret.Append(vbVerticalTab)
+                    End If
                     ret.Append(state)
                 End If
                 If Not String.IsNullOrEmpty(zip) Then
                     ' A space goes before zip only when city or state has text, giving
                     ' "Springfield, MA 01101" or "MA 01101".
-                    If (Not (city = Nothing)) Or (Not (state = Nothing)) Then ret.Append(" ")
+                    If (Not (city = Nothing)) Or (Not (state = Nothing)) Then
+                        ret.Append(" ")
+                    ElseIf ret.Length > 0 Then
+                        ret.Append(vbVerticalTab)
+                    End If
                     ret.Append(zip)
                 End If
                 Return ret.ToString
@@ -388,6 +396,7 @@ Namespace RealEstate.Common
                 Else
                     isEqual = False
                 End If
+                If Not isEqual Then Return False
             Next
             Return isEqual
         End Function
