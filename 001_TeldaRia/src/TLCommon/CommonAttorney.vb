@@ -147,7 +147,7 @@ Namespace TLCommon
                 ' All three parts are non-Nothing at this point, so Length can be read on each
                 ' directly.
                 If Me.firstName.Length = 0 And Me.middleName.Length = 0 And Me.lastName.Length = 0 Then
-                    If m_nameFML.Length > 0 Then
+                    If Not String.IsNullOrEmpty(m_nameFML) Then
                         composite = Me.m_nameFML
                     Else
                         composite = String.Empty
@@ -469,6 +469,7 @@ Namespace TLCommon
                 Else
                     same = False
                 End If
+                If Not same Then Exit For
             Next
 
             Return same
@@ -479,24 +480,24 @@ Namespace TLCommon
         ''' </summary>
         ''' <returns>Numeric value.</returns>
         Overrides Function GetHashCode() As Integer
-            ' Every string field must be non-Nothing here, because calling GetHashCode on a
-            ' Nothing field throws NullReferenceException. firstName, middleName and lastName are
-            ' hashed before the nameFML getter could turn a Nothing part into an empty string.
-            Return Me.address1.GetHashCode() Xor
-                Me.address2.GetHashCode() Xor
-                Me.bbo.GetHashCode() Xor
-                Me.city.GetHashCode() Xor
-                Me.email.GetHashCode() Xor
-                Me.fax.GetHashCode() Xor
-                Me.firmName.GetHashCode() Xor
-                Me.firstName.GetHashCode() Xor
-                Me.middleName.GetHashCode() Xor
-                Me.lastName.GetHashCode() Xor
-                Me.nameFML.GetHashCode() Xor
-                Me.phone.GetHashCode() Xor
-                Me.state.GetHashCode() Xor
-                Me.stateFull.GetHashCode() Xor
-                Me.zip.GetHashCode()
+            ' A string field that is Nothing is hashed as an empty string. firstName, middleName
+            ' and lastName are hashed before the nameFML getter could turn a Nothing part into an
+            ' empty string.
+            Return If(Me.address1, String.Empty).GetHashCode() Xor
+                If(Me.address2, String.Empty).GetHashCode() Xor
+                If(Me.bbo, String.Empty).GetHashCode() Xor
+                If(Me.city, String.Empty).GetHashCode() Xor
+                If(Me.email, String.Empty).GetHashCode() Xor
+                If(Me.fax, String.Empty).GetHashCode() Xor
+                If(Me.firmName, String.Empty).GetHashCode() Xor
+                If(Me.firstName, String.Empty).GetHashCode() Xor
+                If(Me.middleName, String.Empty).GetHashCode() Xor
+                If(Me.lastName, String.Empty).GetHashCode() Xor
+                If(Me.nameFML, String.Empty).GetHashCode() Xor
+                If(Me.phone, String.Empty).GetHashCode() Xor
+                If(Me.state, String.Empty).GetHashCode() Xor
+                If(Me.stateFull, String.Empty).GetHashCode() Xor
+                If(Me.zip, String.Empty).GetHashCode()
         End Function
 
         ''' <summary>
@@ -897,10 +898,11 @@ Namespace TLCommon
         ''' <returns>Generic object type.</returns>
         Function Clone() As Object Implements ICloneable.Clone
             ' This is a shallow copy, so the clone shares the same SourceObject instance and
-            ' UpdateSource on either one writes into the same module record. The event's delegate
-            ' field is copied too, so the clone raises PropertyChanged to the original's
-            ' subscribers.
-            Return Me.MemberwiseClone()
+            ' UpdateSource on either one writes into the same module record. The clone starts
+            ' with no PropertyChanged subscribers.
+            Dim copy As CommonAttorney = DirectCast(Me.MemberwiseClone(), CommonAttorney)
+            copy.PropertyChangedEvent = Nothing
+            Return copy
         End Function
 #End Region
     End Class
