@@ -117,7 +117,7 @@ Public Class CommonParty
             ' This keeps a name that is not split into parts, such as an organisation's, as it was
             ' given.
             If firstName.Length = 0 And middleName.Length = 0 And lastName.Length = 0 Then
-                If m_nameFML.Length > 0 Then
+                If Not String.IsNullOrEmpty(m_nameFML) Then
                     stageName = m_nameFML
                 Else
                     stageName = String.Empty
@@ -164,10 +164,12 @@ Public Class CommonParty
         Get
             Dim stageName As String = String.Empty
 
-            ' Unlike nameFML, this getter does not replace Nothing in the name parts, so all three
-            ' must be non-null here or Length throws.
+            ' As in nameFML, a Nothing name part is first replaced with an empty string.
+            If firstName Is Nothing Then firstName = String.Empty
+            If middleName Is Nothing Then middleName = String.Empty
+            If lastName Is Nothing Then lastName = String.Empty
             If firstName.Length = 0 And middleName.Length = 0 And lastName.Length = 0 Then
-                If m_nameLFM.Length > 0 Then
+                If Not String.IsNullOrEmpty(m_nameLFM) Then
                     stageName = m_nameLFM
                 Else
                     stageName = String.Empty
@@ -515,18 +517,17 @@ Public Class CommonParty
 
 
     ''' <summary>
-    ''' Every field in the hash must be non-null or GetHashCode throws. The String.Empty
-    ''' initialisers keep this true until a setter is given Nothing. Equals calls this first, so the
-    ''' same holds there. XOR lets equal values cancel: firstName and lastName both "Lee" add
+    ''' A field holding Nothing is hashed as an empty string, in line with how Visual Basic
+    ''' compares Nothing with an empty string. XOR lets equal values cancel: firstName and lastName both "Lee" add
     ''' nothing to the hash.
     ''' </summary>
     Public Overrides Function GetHashCode() As Integer
         ' The hash follows mutable fields and changes whenever one of them is edited. An instance
         ' stored as a key in a hashed collection cannot be found again after such an edit.
-        Return address1.GetHashCode Xor address2.GetHashCode Xor city.GetHashCode _
-               Xor firstName.GetHashCode Xor middleName.GetHashCode Xor lastName.GetHashCode _
-               Xor nameFML.GetHashCode Xor state.GetHashCode Xor stateFull.GetHashCode _
-               Xor zip.GetHashCode Xor dob.GetHashCode Xor ssn.GetHashCode Xor gender.GetHashCode
+        Return If(address1, String.Empty).GetHashCode Xor If(address2, String.Empty).GetHashCode Xor If(city, String.Empty).GetHashCode _
+               Xor If(firstName, String.Empty).GetHashCode Xor If(middleName, String.Empty).GetHashCode Xor If(lastName, String.Empty).GetHashCode _
+               Xor If(nameFML, String.Empty).GetHashCode Xor If(state, String.Empty).GetHashCode Xor If(stateFull, String.Empty).GetHashCode _
+               Xor If(zip, String.Empty).GetHashCode Xor If(dob, String.Empty).GetHashCode Xor If(ssn, String.Empty).GetHashCode Xor If(gender, String.Empty).GetHashCode
     End Function
 
     Public Overrides Function ToString() As String
@@ -841,9 +842,8 @@ Public Class CommonParty
                 party.dob = dob
                 party.gender = gender
                 party.homePhone = home_phone
-                ' Criminal is the only target here that receives cell_phone and work_phone. No
-                ' branch in this method writes email, although ConvertTo copies it to several
-                ' types.
+                ' Criminal is the only target here that receives cell_phone and work_phone. Email
+                ' is written back only to the types that ConvertTo copies it to.
                 party.cellPhone = cell_phone
                 party.workPhone = work_phone
 
@@ -882,6 +882,7 @@ Public Class CommonParty
                 party.dob = dob
                 party.gender = gender
                 party.phone = home_phone
+                party.email = email
 
             ElseIf objType Is GetType(GenLit.MA.Person) Then
                 Dim party As GenLit.MA.Person = CType(Me.SourceObject, GenLit.MA.Person)
@@ -901,6 +902,8 @@ Public Class CommonParty
                 party.ssn = ssn
                 party.dob = dob
                 party.gender = gender
+                party.phone = home_phone
+                party.email = email
 
             ElseIf objType Is GetType(PersonalInjury.MA.Person) Then
                 Dim party As PersonalInjury.MA.Person = CType(Me.SourceObject, PersonalInjury.MA.Person)
@@ -920,6 +923,7 @@ Public Class CommonParty
                 party.dob = dob
                 party.gender = gender
                 party.phone = home_phone
+                party.email = email
 
             ElseIf objType Is GetType(Probate.Common.Person) Then
                 Dim party As Probate.Common.Person = CType(Me.SourceObject, Probate.Common.Person)
@@ -939,6 +943,7 @@ Public Class CommonParty
                 party.dob = dob
                 party.gender = gender
                 party.phone = home_phone
+                party.email = email
 
             ElseIf objType Is GetType(RealEstate.Common.Person) Then
                 Dim party As RealEstate.Common.Person = CType(Me.SourceObject, RealEstate.Common.Person)
@@ -959,6 +964,7 @@ Public Class CommonParty
                 party.dob = dob
                 party.gender = gender
                 party.phone = home_phone
+                party.email = email
 
             ElseIf objType Is GetType(WorkersComp.MA.Employee) Then
                 Dim party As WorkersComp.MA.Employee = CType(Me.SourceObject, WorkersComp.MA.Employee)
@@ -1069,11 +1075,13 @@ Public Class CommonParty
     End Sub
 
     ''' <summary>
-    ''' MemberwiseClone is shallow. The clone shares the same SourceObject reference, and because
-    ''' the event's handler list is copied, it starts with the same PropertyChanged subscribers.
+    ''' MemberwiseClone is shallow. The clone shares the same SourceObject reference, but it starts
+    ''' with no PropertyChanged subscribers.
     ''' </summary>
     Public Function Clone() As Object Implements ICloneable.Clone
-        Return MemberwiseClone()
+        Dim copy As CommonParty = CType(MemberwiseClone(), CommonParty)
+        copy.PropertyChangedEvent = Nothing
+        Return copy
     End Function
 
 End Class
