@@ -1842,6 +1842,7 @@ Public Module TL2Database
         If My.Computer.FileSystem.FileExists(TheFileName) Then
             Dim TheFile As StreamReader = My.Computer.FileSystem.OpenTextFileReader(TheFileName)
             Dim LineParts As String()
+            Try
             Using transaction As New TransactionScope
                 Do While Not TheFile.EndOfStream
                     ' Each line holds the full name and the abbreviation, separated by ';'.
@@ -1865,7 +1866,9 @@ Public Module TL2Database
                 ' any line leaves the scope uncompleted.
                 transaction.Complete()
             End Using
-            TheFile.Close()
+            Finally
+                TheFile.Close()
+            End Try
         Else
             Throw New FileNotFoundException(My.Application.Info.ProductName & " was unable to load the state name and abbreviation information" & vbNewLine & _
                                             "into the database - the file 'States.txt' was not found.")
@@ -2055,10 +2058,11 @@ Public Module TL2Database
                     Try
                         command.ExecuteNonQuery()
                     Catch ex As Exception
-                        ' A failed update is logged and not thrown, so callers cannot tell that
+                        ' A failed update is logged and then thrown, so callers can tell that
                         ' the version was not saved.
                         My.Application.Log.WriteEntry("Could not save database version number: " & commandText)
                         My.Application.Log.WriteException(ex)
+                        Throw New DataException("Error saving database version: " & ex.Message, ex)
                     End Try
                 End Using
             End If
@@ -2219,10 +2223,9 @@ Public Module TL2Database
         Dim ID As Integer
         ' We don't do anything if the SSN or Name fields are blank.
 
-        If (theSSN.Length = 0 And theName.Length = 0) Then
-            ' The blank test runs before the empty-mask replacement below. A masked SSN with an
-            ' empty name therefore passes this test, then becomes "" and matches only on name. In
-            ' that case any record with an empty SSN and an empty name is reported.
+        If ((theSSN.Length = 0 Or theSSN = "___-__-____") And theName.Length = 0) Then
+            ' An unfilled SSN mask counts as blank here, so a masked SSN with an empty name
+            ' returns an empty list instead of matching on the empty name.
             Return coiList
         End If
         ' Fix for Bug #369; check for SSN field having no entries.
