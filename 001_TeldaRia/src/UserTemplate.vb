@@ -58,6 +58,7 @@ Partial Public Class UserTemplate
             Else
                 allEqual = False
             End If
+            If Not allEqual Then Exit For
         Next
 
         Return allEqual
