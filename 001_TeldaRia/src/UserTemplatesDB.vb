@@ -314,6 +314,8 @@ Public Class UserTemplatesDB
 
                 Case "System.Data.SQLite"
                     Try
+                        My.Computer.FileSystem.CreateDirectory( _
+                            My.Computer.FileSystem.GetParentPath(newDBFileName))
                         SQLiteConnection.CreateFile(newDBFileName)
                     Catch ex As FileNotFoundException
                         ' This might be thrown if the sqlite engine isn't installed
@@ -329,7 +331,7 @@ Public Class UserTemplatesDB
                     Try
                         Dim myMDBCat As ADOX.Catalog = _
                             New ADOX.Catalog
-                        ' Only the Access path makes the parent folder.
+                        ' The Access path makes the parent folder here.
                         If Not My.Computer.FileSystem.DirectoryExists( _
                             My.Computer.FileSystem.GetParentPath( _
                                 newDBFileName)) Then
