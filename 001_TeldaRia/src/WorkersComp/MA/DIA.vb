@@ -101,6 +101,7 @@ Namespace WorkersComp.MA
                         Else
                             propertiesMatch = False
                         End If
+                        If Not propertiesMatch Then Exit For
                     Next
 
                     Return propertiesMatch
@@ -273,7 +274,7 @@ Namespace WorkersComp.MA
             Dim toRet As New DIA
             ' Non-numeric or empty text returns a blank DIA with id 0 instead of Nothing. Only
             ' numeric text reaches the query below, which concatenates theID directly.
-            If Not IsNumeric(theID) Or theID.Length = 0 Then Return toRet
+            If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return toRet
 
             TL2Database.dbConnect()
             If TL2Database.ConnectionState = Data.ConnectionState.Open Then
