@@ -479,12 +479,16 @@ Public Class Employee
             If Not String.IsNullOrEmpty(state) Then
                 If Not String.IsNullOrEmpty(city) Then
                     theString.Append(", ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
                 End If
                 theString.Append(state)
             End If
             If Not String.IsNullOrEmpty(zip) Then
                 If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then
                     theString.Append(" ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
                 End If
                 theString.Append(zip)
             End If
@@ -765,6 +769,7 @@ Public Class Employee
             Else
                 areMyPropertiesEqual = False
             End If
+            If Not areMyPropertiesEqual Then Exit For
         Next
         Return areMyPropertiesEqual
     End Function
