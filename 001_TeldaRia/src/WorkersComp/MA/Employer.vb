@@ -676,7 +676,7 @@ Namespace WorkersComp.MA
                     Reflection.BindingFlags.DeclaredOnly Or _
                     Reflection.BindingFlags.Public Or _
                     Reflection.BindingFlags.Instance)
-            Dim isEqual As Boolean = False
+            Dim isEqual As Boolean = True
             For Each myProp As Reflection.PropertyInfo In myProperties
                 ' obj has the same type as Me, as checked above, so every property is found on it.
                 Dim objProp As Reflection.PropertyInfo = objType.GetProperty(myProp.Name)
@@ -691,7 +691,7 @@ Namespace WorkersComp.MA
                 Else
                     theFirst = False
                 End If
-                isEqual = theFirst
+                isEqual = isEqual AndAlso theFirst
             Next
             Return isEqual
         End Function
