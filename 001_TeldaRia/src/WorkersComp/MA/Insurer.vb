@@ -408,7 +408,7 @@ Public Class Insurer
                 tempAddress.Append(city)
             End If
             If Not String.IsNullOrEmpty(state) Then
-                If Not String.IsNullOrEmpty(city) Then tempAddress.Append(", ")
+                If tempAddress.Length > 0 Then tempAddress.Append(If(String.IsNullOrEmpty(city), vbVerticalTab, ", "))
                 tempAddress.Append([state])
             End If
             If Not String.IsNullOrEmpty(zip) Then
@@ -433,7 +433,7 @@ Public Class Insurer
                 tempAddress.Append(CRcity)
             End If
             If Not String.IsNullOrEmpty(CRstate) Then
-                If Not String.IsNullOrEmpty(CRcity) Then tempAddress.Append(", ")
+                If tempAddress.Length > 0 Then tempAddress.Append(If(String.IsNullOrEmpty(CRcity), vbVerticalTab, ", "))
                 tempAddress.Append(CRstate)
             End If
             If Not String.IsNullOrEmpty(CRzip) Then
@@ -651,11 +651,11 @@ Public Class Insurer
                 tempAddress.Append(aCity)
             End If
             If Not String.IsNullOrEmpty(aState) Then
-                If Not String.IsNullOrEmpty(aCity) Then tempAddress.Append(", ")
+                If tempAddress.Length > 0 Then tempAddress.Append(If(String.IsNullOrEmpty(aCity), vbVerticalTab, ", "))
                 tempAddress.Append(aState)
             End If
             If Not String.IsNullOrEmpty(aZip) Then
-                If Not String.IsNullOrEmpty(aCity) Or Not String.IsNullOrEmpty(aState) Then tempAddress.Append(" ")
+                If tempAddress.Length > 0 Then tempAddress.Append(If(String.IsNullOrEmpty(aCity) AndAlso String.IsNullOrEmpty(aState), vbVerticalTab, " "))
                 tempAddress.Append(aZip)
             End If
             If Not String.IsNullOrEmpty(aBBONum) Then
@@ -1268,7 +1268,7 @@ Public Class Insurer
 
     Public Shared Function GetInsurer(ByVal theID As String) As Insurer
         Dim newObj = New Insurer
-        If Not IsNumeric(theID) Or theID.Length = 0 Then
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then
             Return newObj
         End If
         Dim theCommand As System.Data.Common.DbCommand
