@@ -740,6 +740,7 @@ Public Class MedicalTreatment
                 Else
                     Val = False
                 End If
+                If Not Val Then Return False
             Next
             Return Val
         End If
