@@ -228,11 +228,11 @@ Public Class ThirdParty
 				tmp.Append(city)
 			End If
 			If Not String.IsNullOrEmpty(state) Then
-				If Not String.IsNullOrEmpty(city) Then tmp.Append(", ")
+				If Not String.IsNullOrEmpty(city) Then tmp.Append(", ") Else If tmp.Length > 0 Then tmp.Append(vbVerticalTab)
 				tmp.Append(state)
 			End If
 			If Not String.IsNullOrEmpty(zip) Then
-				If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then tmp.Append(" ")
+				If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then tmp.Append(" ") Else If tmp.Length > 0 Then tmp.Append(vbVerticalTab)
 				tmp.Append(zip)
 			End If
 			Return tmp.ToString
@@ -444,11 +444,11 @@ Public Class ThirdParty
 				tmp.Append(aCity)
 			End If
 			If Not String.IsNullOrEmpty(aState) Then
-				If Not String.IsNullOrEmpty(aCity) Then tmp.Append(", ")
+				If Not String.IsNullOrEmpty(aCity) Then tmp.Append(", ") Else If tmp.Length > 0 Then tmp.Append(vbVerticalTab)
 				tmp.Append(aState)
 			End If
 			If Not String.IsNullOrEmpty(aZip) Then
-				If Not String.IsNullOrEmpty(aCity) Or Not String.IsNullOrEmpty(aState) Then tmp.Append(" ")
+				If Not String.IsNullOrEmpty(aCity) Or Not String.IsNullOrEmpty(aState) Then tmp.Append(" ") Else If tmp.Length > 0 Then tmp.Append(vbVerticalTab)
 				tmp.Append(aZip)
 			End If
 			If Not String.IsNullOrEmpty(aBBONum) Then
@@ -528,6 +528,7 @@ Public Class ThirdParty
 						match = False
 					End If
 				End If
+				If Not match Then Return False
 			Next
 
 			Return match
