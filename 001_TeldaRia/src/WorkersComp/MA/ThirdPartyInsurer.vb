@@ -425,6 +425,8 @@ Public Class ThirdPartyInsurer
                 ' starting a new one.
                 If Not String.IsNullOrEmpty(city) Then
                     ss.Append(", ")
+                ElseIf ss.Length > 0 Then
+                    ss.Append(ControlChars.VerticalTab)
                 End If
                 ss.Append(state)
             End If
@@ -433,6 +435,8 @@ Public Class ThirdPartyInsurer
                 ' line.
                 If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then
                     ss.Append(" ")
+                ElseIf ss.Length > 0 Then
+                    ss.Append(ControlChars.VerticalTab)
                 End If
                 ss.Append(zip)
             End If
@@ -465,12 +469,16 @@ Public Class ThirdPartyInsurer
             If Not String.IsNullOrEmpty(CRstate) Then
                 If Not String.IsNullOrEmpty(CRcity) Then
                     ss.Append(", ")
+                ElseIf ss.Length > 0 Then
+                    ss.Append(ControlChars.VerticalTab)
                 End If
                 ss.Append(CRstate)
             End If
             If Not String.IsNullOrEmpty(CRzip) Then
                 If Not String.IsNullOrEmpty(CRcity) Or Not String.IsNullOrEmpty(CRstate) Then
                     ss.Append(" ")
+                ElseIf ss.Length > 0 Then
+                    ss.Append(ControlChars.VerticalTab)
                 End If
                 ss.Append(CRzip)
             End If
@@ -724,12 +732,16 @@ Public Class ThirdPartyInsurer
             If Not String.IsNullOrEmpty(aState) Then
                 If Not String.IsNullOrEmpty(aCity) Then
                     ss.Append(", ")
+                ElseIf ss.Length > 0 Then
+                    ss.Append(ControlChars.VerticalTab)
                 End If
                 ss.Append(aState)
             End If
             If Not String.IsNullOrEmpty(aZip) Then
                 If Not String.IsNullOrEmpty(aCity) Or Not String.IsNullOrEmpty(aState) Then
                     ss.Append(" ")
+                ElseIf ss.Length > 0 Then
+                    ss.Append(ControlChars.VerticalTab)
                 End If
                 ss.Append(aZip)
             End If
