@@ -271,11 +271,19 @@ Public Class VocationalRehabilitation
                 tmp.Append(Me.city)
             End If
             If Not String.IsNullOrEmpty(Me.state) Then
-                If Not String.IsNullOrEmpty(Me.city) Then tmp.Append(", ")
+                If Not String.IsNullOrEmpty(Me.city) Then
+                    tmp.Append(", ")
+                ElseIf tmp.Length > 0 Then
+                    tmp.Append(ControlChars.VerticalTab)
+                End If
                 tmp.Append(Me.state)
             End If
             If Not String.IsNullOrEmpty(Me.zip) Then
-                If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then tmp.Append(" ")
+                If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then
+                    tmp.Append(" ")
+                ElseIf tmp.Length > 0 Then
+                    tmp.Append(ControlChars.VerticalTab)
+                End If
                 tmp.Append(Me.zip)
             End If
             Return tmp.ToString
