@@ -39,6 +39,7 @@ Class dlgError
             ' This is the same string the caller uploads.
             dlg.txtError.Text = m_errorMessage
             dlg.ShowDialog()
+            dlg.Dispose()
             dlg = Nothing
         Catch ex As Exception
             MessageBox.Show("The details could not be displayed because of this error:" & ControlChars.NewLine & ex.Message, "Error Displaying Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
