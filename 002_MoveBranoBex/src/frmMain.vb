@@ -831,6 +831,12 @@ Public Class frmMain
           Dim current As Integer = 0
 
           For Each entry In migrationZip
+            'Stop extracting if the user cancelled the wizard
+            If Me.ExtractMigrationWorker.CancellationPending Then
+              e.Result = New OperationCanceledException()
+              Exit Sub
+            End If
+
             current += 1
 
             ' Progress is reported before each entry is extracted. For example, entry 3 of 12
