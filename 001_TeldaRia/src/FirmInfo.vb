@@ -160,15 +160,14 @@ Public Class FirmInfo
                 out.Append(Me.city)
             End If
             If Not String.IsNullOrEmpty(Me.state) Then
-                ' The comma goes in only after a city, so state and zip share the city's line
-                ' rather than starting a new one.
-                If Not String.IsNullOrEmpty(city) Then out.Append(", ")
+                ' The comma goes in only after a city; without a city, state starts a new line.
+                If Not String.IsNullOrEmpty(city) Then out.Append(", ") Else If out.Length > 0 Then out.Append(vbVerticalTab)
                 out.Append(Me.state)
             End If
             If Not String.IsNullOrEmpty(Me.zip) Then
                 ' The space before the zip goes in only when something precedes it on the city
                 ' line.
-                If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then out.Append(" ")
+                If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then out.Append(" ") Else If out.Length > 0 Then out.Append(vbVerticalTab)
                 out.Append(Me.zip)
             End If
             Return out.ToString

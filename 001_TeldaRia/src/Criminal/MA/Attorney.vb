@@ -399,6 +399,8 @@ Public Class Attorney
 			If Not String.IsNullOrEmpty(zip) Then
 				If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then
 					theRet.Append(" ")
+				ElseIf theRet.Length > 0 Then
+					theRet.Append(Chr(11))
 				End If
 				theRet.Append(zip)
 			End If
@@ -443,6 +445,8 @@ Public Class Attorney
 			If Not String.IsNullOrEmpty(zip) Then
 				If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then
 					theRet.Append(" ")
+				ElseIf theRet.Length > 0 Then
+					theRet.Append(Chr(11))
 				End If
 				theRet.Append(zip)
 			End If

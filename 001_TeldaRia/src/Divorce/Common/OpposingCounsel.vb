@@ -311,15 +311,14 @@ Public Class OpposingCounsel
                 sb.Append(city)
             End If
             If Not String.IsNullOrEmpty(state) Then
-                ' State shares the city line. When city is empty, state is appended with no
-                ' separator directly after the street lines.
-                If Not String.IsNullOrEmpty(city) Then sb.Append(", ")
+                ' State shares the city line. When city is empty, state starts a new line.
+                If Not String.IsNullOrEmpty(city) Then sb.Append(", ") Else If sb.Length > 0 Then sb.Append(vbVerticalTab)
                 sb.Append(state)
             End If
             If Not String.IsNullOrEmpty(zip) Then
                 ' Zip follows city or state after a space, for example "city, ST zip". When both
-                ' are empty, zip is appended with no separator after the street lines.
-                If (Not String.IsNullOrEmpty(city)) Or (Not String.IsNullOrEmpty(state)) Then sb.Append(" ")
+                ' are empty, zip starts a new line.
+                If (Not String.IsNullOrEmpty(city)) Or (Not String.IsNullOrEmpty(state)) Then sb.Append(" ") Else If sb.Length > 0 Then sb.Append(vbVerticalTab)
                 sb.Append(zip)
             End If
 
@@ -350,11 +349,11 @@ Public Class OpposingCounsel
                 sb.Append(city)
             End If
             If Not String.IsNullOrEmpty(state) Then
-                If Not String.IsNullOrEmpty(city) Then sb.Append(", ")
+                If Not String.IsNullOrEmpty(city) Then sb.Append(", ") Else If sb.Length > 0 Then sb.Append(vbVerticalTab)
                 sb.Append(state)
             End If
             If Not String.IsNullOrEmpty(zip) Then
-                If (Not String.IsNullOrEmpty(city)) Or (Not String.IsNullOrEmpty(state)) Then sb.Append(" ")
+                If (Not String.IsNullOrEmpty(city)) Or (Not String.IsNullOrEmpty(state)) Then sb.Append(" ") Else If sb.Length > 0 Then sb.Append(vbVerticalTab)
                 sb.Append(zip)
             End If
             ' Each of these lines carries its own label, for example "BBO # n", "Phone: p" or

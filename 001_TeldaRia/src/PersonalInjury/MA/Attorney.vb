@@ -350,6 +350,8 @@ Namespace PersonalInjury.MA
 				If Not String.IsNullOrEmpty(Me.zip) Then
 					If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then
 						theString.Append(" ")
+					ElseIf theString.Length > 0 Then
+						theString.Append(Constants.vbVerticalTab)
 					End If
 					theString.Append(Me.zip)
 				End If
@@ -395,6 +397,8 @@ Namespace PersonalInjury.MA
 				If Not String.IsNullOrEmpty(Me.zip) Then
 					If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then
 						theString.Append(" ")
+					ElseIf theString.Length > 0 Then
+						theString.Append(Constants.vbVerticalTab)
 					End If
 					theString.Append(Me.zip)
 				End If

@@ -715,12 +715,12 @@ Public Class Person
             End If
             If Not String.IsNullOrEmpty(state) Then
                 ' The comma is added only when a city precedes the state.
-                If Not String.IsNullOrEmpty(city) Then sbAddress.Append(", ")
+                If Not String.IsNullOrEmpty(city) Then sbAddress.Append(", ") Else If sbAddress.Length > 0 Then sbAddress.Append(vbVerticalTab)
                 sbAddress.Append(state)
             End If
             If Not String.IsNullOrEmpty(zip) Then
                 ' The space before zip is added when either a city or a state precedes it.
-                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then sbAddress.Append(" ")
+                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then sbAddress.Append(" ") Else If sbAddress.Length > 0 Then sbAddress.Append(vbVerticalTab)
                 sbAddress.Append(zip)
             End If
 

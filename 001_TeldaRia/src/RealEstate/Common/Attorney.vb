@@ -229,11 +229,11 @@ Public Class Attorney
             If Not String.IsNullOrEmpty(state) Then
                 ' The separator depends on city rather than on the buffer length, so that state
                 ' stays on the same line as city.
-                If Not String.IsNullOrEmpty(city) Then stAddress.Append(", ")
+                If Not String.IsNullOrEmpty(city) Then stAddress.Append(", ") Else If stAddress.Length > 0 Then stAddress.Append(ControlChars.VerticalTab)
                 stAddress.Append(state)
             End If
             If Not String.IsNullOrEmpty(zip) Then
-                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then stAddress.Append(" ")
+                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then stAddress.Append(" ") Else If stAddress.Length > 0 Then stAddress.Append(ControlChars.VerticalTab)
                 stAddress.Append(zip)
             End If
             Return stAddress.ToString
@@ -261,11 +261,11 @@ Public Class Attorney
                 stAddress.Append(city)
             End If
             If Not String.IsNullOrEmpty(state) Then
-                If Not String.IsNullOrEmpty(city) Then stAddress.Append(", ")
+                If Not String.IsNullOrEmpty(city) Then stAddress.Append(", ") Else If stAddress.Length > 0 Then stAddress.Append(ControlChars.VerticalTab)
                 stAddress.Append(state)
             End If
             If Not String.IsNullOrEmpty(zip) Then
-                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then stAddress.Append(" ")
+                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then stAddress.Append(" ") Else If stAddress.Length > 0 Then stAddress.Append(ControlChars.VerticalTab)
                 stAddress.Append(zip)
             End If
             If Not String.IsNullOrEmpty(bboNum) Then

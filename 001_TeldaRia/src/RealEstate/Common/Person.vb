@@ -660,11 +660,11 @@ Public Class Person
                 theString.Append(city)
             End If
             If String.IsNullOrEmpty(state) = False Then
-                If String.IsNullOrEmpty(city) = False Then theString.Append(", ")
+                If String.IsNullOrEmpty(city) = False Then theString.Append(", ") Else If theString.Length > 0 Then theString.Append(vbVerticalTab)
                 theString.Append(state)
             End If
             If String.IsNullOrEmpty(zip) = False Then
-                If String.IsNullOrEmpty(city) = False Or String.IsNullOrEmpty(state) = False Then theString.Append(" ")
+                If String.IsNullOrEmpty(city) = False Or String.IsNullOrEmpty(state) = False Then theString.Append(" ") Else If theString.Length > 0 Then theString.Append(vbVerticalTab)
                 theString.Append(zip)
             End If
             Return theString.ToString

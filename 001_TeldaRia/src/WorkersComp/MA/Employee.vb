@@ -686,12 +686,16 @@ Public Class Employee
             If Not String.IsNullOrEmpty(aState) Then
                 If Not String.IsNullOrEmpty(aCity) Then
                     theString.Append(", ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
                 End If
                 theString.Append(aState)
             End If
             If Not String.IsNullOrEmpty(aZip) Then
                 If Not String.IsNullOrEmpty(aCity) Or Not String.IsNullOrEmpty(aState) Then
                     theString.Append(" ")
+                ElseIf theString.Length > 0 Then
+                    theString.Append(vbVerticalTab)
                 End If
                 theString.Append(aZip)
             End If

@@ -346,12 +346,16 @@ Namespace WorkersComp.MA
                 If Not String.IsNullOrEmpty(Me.state) Then
                     If Not String.IsNullOrEmpty(Me.city) Then
                         sb.Append(", ")
+                    ElseIf sb.Length > 0 Then
+                        sb.Append(vbVerticalTab)
                     End If
                     sb.Append(Me.state)
                 End If
                 If Not String.IsNullOrEmpty(Me.zip) Then
                     If Not String.IsNullOrEmpty(Me.city) Or Not String.IsNullOrEmpty(Me.state) Then
                         sb.Append(" ")
+                    ElseIf sb.Length > 0 Then
+                        sb.Append(vbVerticalTab)
                     End If
                     sb.Append(Me.zip)
                 End If
@@ -581,12 +585,16 @@ Namespace WorkersComp.MA
                 If Not String.IsNullOrEmpty(Me.aState) Then
                     If Not String.IsNullOrEmpty(Me.aCity) Then
                         sb.Append(", ")
+                    ElseIf sb.Length > 0 Then
+                        sb.Append(vbVerticalTab)
                     End If
                     sb.Append(Me.aState)
                 End If
                 If Not String.IsNullOrEmpty(Me.aZip) Then
                     If Not String.IsNullOrEmpty(Me.aCity) Or Not String.IsNullOrEmpty(Me.aState) Then
                         sb.Append(" ")
+                    ElseIf sb.Length > 0 Then
+                        sb.Append(vbVerticalTab)
                     End If
                     sb.Append(Me.aZip)
                 End If

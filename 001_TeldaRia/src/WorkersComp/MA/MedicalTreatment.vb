@@ -330,6 +330,8 @@ Public Class MedicalTreatment
             If Not String.IsNullOrEmpty(state) Then
                 If Not String.IsNullOrEmpty(city) Then
                     ret.Append(", ")
+                ElseIf ret.Length > 0 Then
+                    ret.Append(CChar(vbVerticalTab))
                 End If
                 ret.Append(state)
             End If
@@ -338,6 +340,8 @@ Public Class MedicalTreatment
                 ' A space goes before the zip whenever a city or a state precedes it on that line.
                 If Not (String.IsNullOrEmpty(city) = True And String.IsNullOrEmpty(state) = True) Then
                     ret.Append(" ")
+                ElseIf ret.Length > 0 Then
+                    ret.Append(CChar(vbVerticalTab))
                 End If
                 ret.Append(zip)
             End If
@@ -370,6 +374,8 @@ Public Class MedicalTreatment
             If Not String.IsNullOrEmpty(Pstate) Then
                 If Not String.IsNullOrEmpty(Pcity) Then
                     ret.Append(", ")
+                ElseIf ret.Length > 0 Then
+                    ret.Append(CChar(vbVerticalTab))
                 End If
                 ret.Append(Pstate)
             End If
@@ -377,6 +383,8 @@ Public Class MedicalTreatment
             If Not String.IsNullOrEmpty(Pzip) Then
                 If Not (String.IsNullOrEmpty(Pcity) = True And String.IsNullOrEmpty(Pstate) = True) Then
                     ret.Append(" ")
+                ElseIf ret.Length > 0 Then
+                    ret.Append(CChar(vbVerticalTab))
                 End If
                 ret.Append(Pzip)
             End If
@@ -651,6 +659,8 @@ Public Class MedicalTreatment
             If Not String.IsNullOrEmpty(aState) Then
                 If Not String.IsNullOrEmpty(aCity) Then
                     ret.Append(", ")
+                ElseIf ret.Length > 0 Then
+                    ret.Append(CChar(vbVerticalTab))
                 End If
                 ret.Append(aState)
             End If
@@ -658,6 +668,8 @@ Public Class MedicalTreatment
             If Not String.IsNullOrEmpty(aZip) Then
                 If Not (String.IsNullOrEmpty(aCity) = True And String.IsNullOrEmpty(aState) = True) Then
                     ret.Append(" ")
+                ElseIf ret.Length > 0 Then
+                    ret.Append(CChar(vbVerticalTab))
                 End If
                 ret.Append(aZip)
             End If
