@@ -358,6 +358,7 @@ Public Class Attorney
             Else
                 IsEqual = False
             End If
+            If Not IsEqual Then Exit For
         Next
         Return IsEqual
     End Function
