@@ -803,8 +803,8 @@ Public Class Person
         End Set
     End Property
     ''' <summary>
-    ''' The age in whole years is the day count since dob divided by 365 and truncated, with no
-    ''' leap-day adjustment. For example, 3653 days gives Fix(10.008) = 10. A dob that IsDate
+    ''' The age in whole years is the count of birthdays passed since dob. For example, one day
+    ''' before the tenth birthday gives 9. A dob that IsDate
     ''' rejects, including an empty one, gives an empty string. The date text is parsed under the
     ''' current culture.
     ''' </summary>
@@ -812,7 +812,10 @@ Public Class Person
         Get
             Dim theAge As String
             If IsDate(dob) Then
-                theAge = Fix(DateDiff(DateInterval.Day, CDate(dob), Date.Today) / 365)
+                Dim birth As Date = CDate(dob)
+                Dim years As Integer = Date.Today.Year - birth.Year
+                If years > 0 AndAlso birth.AddYears(years) > Date.Today Then years -= 1
+                theAge = CStr(years)
             Else
                 theAge = String.Empty
             End If

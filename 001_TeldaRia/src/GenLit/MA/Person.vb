@@ -475,13 +475,16 @@ Namespace GenLit.MA
         End Property
 
         ''' <summary>
-        ''' Returns an empty string when dob does not parse as a date. Otherwise the whole days up
-        ''' to today are divided by 365 and truncated. Example: 3652 days gives 10.005, shown as 10.
+        ''' Returns an empty string when dob does not parse as a date. Otherwise the birthdays
+        ''' passed up to today are counted. Example: one day before the tenth birthday gives 9.
         ''' </summary>
         Public ReadOnly Property age As String
             Get
                 If IsDate(dob) Then
-                    Return Fix(DateDiff(DateInterval.Day, CDate(dob), DateTime.Today) / 365)
+                    Dim birth As Date = CDate(dob)
+                    Dim years As Integer = DateTime.Today.Year - birth.Year
+                    If years > 0 AndAlso birth.AddYears(years) > DateTime.Today Then years -= 1
+                    Return CStr(years)
                 Else
                     Return String.Empty
                 End If

@@ -403,15 +403,17 @@ Public Class Employee
         End Set
     End Property
     ''' <summary>
-    ''' Whole years are the days elapsed divided by 365, truncated by Fix. Leap days are not
-    ''' counted, so 14600 days already gives 40, about ten days before a 40th birthday. Returns
+    ''' Whole years are the birthdays passed, so the age goes up on the birthday itself. Returns
     ''' empty text when dob does not parse as a date under the current culture.
     ''' </summary>
     Public ReadOnly Property age As String
         Get
             Dim returnString As String
             If IsDate(dob) Then
-                returnString = CStr(Fix((DateDiff(DateInterval.Day, CDate(dob), Date.Today)) / 365))
+                Dim birth As Date = CDate(dob)
+                Dim years As Integer = Date.Today.Year - birth.Year
+                If years > 0 AndAlso birth.AddYears(years) > Date.Today Then years -= 1
+                returnString = CStr(years)
             Else
                 returnString = String.Empty
             End If
