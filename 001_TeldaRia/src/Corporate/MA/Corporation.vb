@@ -1026,7 +1026,7 @@ Namespace Corporate.MA
             ' Empty or non-numeric input returns a blank Corporation, never Nothing. The same
             ' blank item comes back when the connection is closed or no row matches; its id stays
             ' 0.
-            If Not IsNumeric(theID) Or theID.Length = 0 Then Return theItem
+            If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return theItem
             dbConnect()
             If ConnectionState = ConnectionState.Open Then
                 Using theCommand As DbCommand = NewCommand("SELECT * FROM [CorporateInfo] WHERE id=" & theID)

@@ -957,7 +957,7 @@ Public Class Attorney
 	''' </summary>
 	Public Shared Function GetAttorney(ByVal theID As String) As Attorney
 		Dim aReturnItem As New Attorney
-		If Not IsNumeric(theID) Or theID.Length = 0 Then
+		If Not IsNumeric(theID) OrElse theID.Length = 0 Then
 			Return aReturnItem
 		End If
 		TeldaRia.dbConnect()

@@ -1692,7 +1692,7 @@ Public Class Person
         Dim tmpData As New Person
         ' This returns before dbConnect, so an unset reference costs no database work. IsNumeric
         ' also accepts values such as "1.5", which simply match no row.
-        If IsNumeric(theID) = False Or theID.Length = 0 Then Return tmpData
+        If IsNumeric(theID) = False OrElse theID.Length = 0 Then Return tmpData
         dbConnect()
         If TL2Database.ConnectionState = System.Data.ConnectionState.Open Then
             Using myCommand As DbCommand = NewCommand("SELECT * FROM [crPeople] WHERE id=" & theID)

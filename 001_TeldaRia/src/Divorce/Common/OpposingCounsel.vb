@@ -960,7 +960,7 @@ Public Class OpposingCounsel
 
         ' Only numeric text is concatenated into the query. Empty, non-numeric or unmatched ids
         ' all return a blank record with id 0, so callers tell "not found" apart by checking id.
-        If Not IsNumeric(theID) Or theID.Length = 0 Then Return result
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return result
 
         dbConnect()
 

@@ -1570,7 +1570,7 @@ Public Class Party
         Dim thisParty As New Party
         ' Or evaluates both sides, so theID must not be Nothing. Any string IsNumeric accepts,
         ' such as "1.5", goes into the query as typed.
-        If Not IsNumeric(theID) Or theID.Length = 0 Then Return thisParty
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return thisParty
         dbConnect()
         If TL2Database.ConnectionState = System.Data.ConnectionState.Open Then
             Using clsComm As DbCommand = NewCommand("SELECT * FROM [ClientInfo] WHERE id=" & theID)

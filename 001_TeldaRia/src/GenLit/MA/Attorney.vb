@@ -718,7 +718,7 @@ Public Class Attorney
         ' Empty or non-numeric text returns a blank Attorney with id 0 without opening the
         ' database. A numeric id with no matching row also returns a blank one.
         Dim MyAttorney As New Attorney
-        If Not IsNumeric(theID) Or theID.Length = 0 Then
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then
             Return MyAttorney
         End If
         dbConnect()

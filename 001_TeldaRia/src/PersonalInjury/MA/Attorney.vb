@@ -790,7 +790,7 @@ Namespace PersonalInjury.MA
 			Dim theAttorney As New Attorney
 			' An empty or non-numeric ID returns a new, unsaved Attorney rather than Nothing. Only
 			' text that IsNumeric accepts is placed into the query string.
-			If Not IsNumeric(theID) Or theID.Length = 0 Then
+			If Not IsNumeric(theID) OrElse theID.Length = 0 Then
 				Return theAttorney
 			Else
 				TL2Database.dbConnect()

@@ -727,7 +727,7 @@ Public Class Attorney
         Dim retAttorney As New Attorney
         ' A non-numeric or empty id returns a blank Attorney with id 0 rather than Nothing. A
         ' numeric id with no matching row returns the same blank object.
-        If Not IsNumeric(theID) Or theID.Length = 0 Then Return retAttorney
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return retAttorney
         TL2Database.dbConnect()
         If TL2Database.ConnectionState = ConnectionState.Open Then
             Using readCMD As DbCommand = TL2Database.NewCommand("SELECT * FROM [PAttorneyInfo] WHERE id=" & theID)

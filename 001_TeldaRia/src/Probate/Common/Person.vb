@@ -1258,7 +1258,7 @@ Public Class Person
     ''' </summary>
     Public Shared Function GetPerson(theID As String) As Person
         Dim RV As New Person
-        If Not IsNumeric(theID) Or theID.Length = 0 Then Return RV
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return RV
 
         TL2Database.dbConnect()
 

@@ -371,7 +371,7 @@ Namespace RealEstate.Common
 		Shared Function GetDeed(theID As String) As Common.Deed
 			Dim returnValue As New Common.Deed
 			' An empty or non-numeric id returns a new blank Deed with id 0 instead of Nothing.
-			If Not (IsNumeric(theID)) Or theID.Length = 0 Then
+			If Not (IsNumeric(theID)) OrElse theID.Length = 0 Then
 				GetDeed = returnValue
 			Else
 				TL2Database.dbConnect()

@@ -1212,7 +1212,7 @@ Public Class Person
         Dim outPerson As New Person
         ' An empty or non-numeric id returns a blank Person (id 0) rather than Nothing, and so
         ' does an id that matches no row. Calling Save on that object inserts a new row.
-        If Not IsNumeric(theID) Or theID.Length = 0 Then Return outPerson ' nothing to do here...
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return outPerson ' nothing to do here...
 
         Dim theQuery As String = "SELECT * FROM [rePeople] WHERE id=" & theID
         ' get the person from the database.

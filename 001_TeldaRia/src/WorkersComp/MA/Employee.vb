@@ -1367,7 +1367,7 @@ Public Class Employee
     Public Shared Function GetPerson(theID As String) As Employee
         Dim returnItem As New Employee
         ' The IsNumeric check runs before theID is joined into the query text.
-        If Not IsNumeric(theID) Or theID.Length = 0 Then Return returnItem
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return returnItem
         dbConnect()
         If ConnectionState = ConnectionState.Open Then
             Using theCommand As DbCommand = NewCommand("SELECT * FROM [EmployeeInfo] WHERE id=" & theID)

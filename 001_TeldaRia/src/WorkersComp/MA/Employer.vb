@@ -1219,7 +1219,7 @@ Namespace WorkersComp.MA
         Public Shared Function GetPerson(ByVal theID As String) As Employer
             Dim returnPartyInfo As New Employer
 
-            If Not IsNumeric(theID) Or theID.Length = 0 Then
+            If Not IsNumeric(theID) OrElse theID.Length = 0 Then
                 Return returnPartyInfo
             End If
 

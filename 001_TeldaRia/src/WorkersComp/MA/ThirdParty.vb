@@ -910,7 +910,7 @@ Public Class ThirdParty
 		' The IsNumeric check comes before theID is placed into the SQL text. An empty or
 		' non-numeric value returns a new ThirdParty with id 0, the same result as an id that is
 		' not found.
-		If Not IsNumeric(theID) Or theID.Length = 0 Then Return itm
+		If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return itm
 		TL2Database.dbConnect()
 		If TL2Database.ConnectionState = ConnectionState.Open Then
 			Using comm As DbCommand = TL2Database.NewCommand("SELECT * FROM [TPInfo] WHERE id=" & theID)

@@ -1169,7 +1169,7 @@ Public Class ThirdPartyInsurer
     ''' </summary>
     Public Shared Function GetInsurer(ByVal theID As String) As ThirdPartyInsurer
         Dim x As New ThirdPartyInsurer
-        If Not IsNumeric(theID) Or theID.Length = 0 Then Return x
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return x
 
         dbConnect()
         If ConnectionState = ConnectionState.Open Then

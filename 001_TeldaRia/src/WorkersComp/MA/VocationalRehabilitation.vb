@@ -844,7 +844,7 @@ Public Class VocationalRehabilitation
         ' An empty or non-numeric id returns a blank record with id 0 without touching the
         ' database. The same blank record comes back when no row matches or the connection did not
         ' open.
-        If Not IsNumeric(theID) Or theID.Length = 0 Then Return retVal
+        If Not IsNumeric(theID) OrElse theID.Length = 0 Then Return retVal
         dbConnect()
         If ConnectionState = ConnectionState.Open Then
             Using cmd As DbCommand = NewCommand("SELECT * FROM [VRInfo] WHERE id=" & theID)
