@@ -65,6 +65,7 @@ Public Class frmMain
 
       Dim aboutForm As New frmAbout
       aboutForm.ShowDialog()
+      aboutForm.Dispose()
 
     End If
   End Sub
@@ -449,6 +450,12 @@ Public Class frmMain
     ' Any error on any case stops the whole backup. The exception is stored in e.Result, so the
     ' wizard closes.
     For Each myTLCase As TLCase In TLCase.GetCases(True, "")
+      'Stop copying case files if the user cancelled the wizard
+      If Me.CreateMigrationWorker.CancellationPending Then
+        e.Result = New OperationCanceledException()
+        Exit Sub
+      End If
+
       Try
         'Increment the current entry we are working with
         currentCase += 1

@@ -10,6 +10,7 @@ Namespace My
             dlgErr.errorMessage = strErrorMessage
 
             Dim returnValue As DialogResult = dlgErr.ShowDialog
+            dlgErr.Dispose()
 
             ' Retry and Abort both mean the box was checked. Sending runs before the exit check,
             ' so Exit Program still reports first.
