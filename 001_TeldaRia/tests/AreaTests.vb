@@ -8,12 +8,17 @@ Public Class AreaTests
         RoundTrip(New Divorce.Common.Party, Function(id) Divorce.Common.Party.GetParty(CStr(id)))
         RoundTrip(New Divorce.Common.OpposingCounsel, Function(id) Divorce.Common.OpposingCounsel.GetOpposingCounsel(CStr(id)))
         RoundTrip(New Divorce.Common.Child With {.caseReference = 3}, Function(id) If(Divorce.Common.Child.GetChildren().Cast(Of Divorce.Common.Child).FirstOrDefault(Function(c) c.id = CLng(id)), New Divorce.Common.Child))
+
+        ' A state with no city starts its own line, and the age goes up only on the birthday.
+        Dim party As New Divorce.Common.Party With {.address1 = "12 Main St", .state = "MA", .dob = Date.Today.AddYears(-40).AddDays(5).ToShortDateString}
+        Assert.Equal("12 Main St" & vbVerticalTab & "MA", party.AddressBlock)
+        Assert.Equal("39", party.age)
     End Sub
 
     <Fact>
     Public Sub Criminal_PersonAttorney()
         RoundTrip(New Criminal.MA.Person, Function(id) Criminal.MA.Person.GetPerson(CStr(id)))
-        RoundTrip(New Criminal.MA.Attorney, Function(id) Criminal.MA.Attorney.GetAttorney(CStr(id)))
+        Assert.False(RoundTrip(New Criminal.MA.Attorney, Function(id) Criminal.MA.Attorney.GetAttorney(CStr(id))).hasChanged)
     End Sub
 
     <Fact>
@@ -39,6 +44,10 @@ Public Class AreaTests
         heir.Save()
         TL2Database.FixProbateDecedentPTypes()
         Assert.Equal("Decedent Heir", Probate.Common.Person.GetPerson(CStr(heir.id)).pType)
+
+        heir.hasChanged = False
+        heir.email = "hal@heirs.example"
+        Assert.True(heir.hasChanged)
     End Sub
 
     <Fact>
@@ -65,6 +74,7 @@ Public Class AreaTests
     Public Sub Corporate_CorporationParty()
         RoundTrip(New Corporate.MA.Corporation, Function(id) Corporate.MA.Corporation.GetCorporation(CStr(id)))
         RoundTrip(New Corporate.MA.Party, Function(id) Corporate.MA.Party.GetParty(CStr(id)))
+        Assert.Equal(0L, Corporate.MA.Party.GetParty(Nothing).id)
     End Sub
 
     <Fact>

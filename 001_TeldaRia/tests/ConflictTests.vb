@@ -26,6 +26,9 @@ Public Class ConflictTests
         Assert.Empty(TL2Database.CheckForConflictsOfInterest("999-99-9999", "Pat Smith", other.index).Cast(Of String).Where(Function(s) Not s.StartsWith("*")))
         Assert.Contains("*Consultation List (Pat Smith)", TL2Database.CheckForConflictsOfInterest("", "Pat Smith", current.index).Cast(Of String))
         Assert.Empty(TL2Database.CheckForConflictsOfInterest("", "", current.index))
+        ' An unfilled SSN mask is blank too, so it does not match the unnamed party below.
+        Call New Divorce.Common.Party With {.caseReference = other.index}.Save()
+        Assert.Empty(TL2Database.CheckForConflictsOfInterest("___-__-____", "", current.index))
     End Sub
 
     <Fact>

@@ -27,6 +27,18 @@ Public Class ConversionTests
         fromChild.UpdateSource()
         Assert.Equal("Ann Park", stored.fullName)
         Assert.Throws(Of InvalidCastException)(Function() stored.ConvertTo(GetType(String)))
+
+        ' An edited email goes back to a source that carries one; edits to a clone reach no
+        ' handler of the original.
+        Dim spouse As New Divorce.Common.Party With {.firstName = "Sam", .email = "sam@old.example"}
+        Dim fromSpouse = CType(spouse.ConvertTo(GetType(TLCommon.CommonParty)), TLCommon.CommonParty)
+        Dim heard As New List(Of String)
+        AddHandler fromSpouse.PropertyChanged, Sub(s, e) heard.Add(e.PropertyName)
+        CType(fromSpouse.Clone(), TLCommon.CommonParty).city = "Lynn"
+        Assert.Empty(heard)
+        fromSpouse.email = "sam@new.example"
+        fromSpouse.UpdateSource()
+        Assert.Equal("sam@new.example", spouse.email)
     End Sub
 
     <Fact>

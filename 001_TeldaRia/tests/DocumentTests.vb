@@ -50,6 +50,8 @@ Public Class PerUserDocumentTests
 
     <Fact>
     Public Sub UserTemplates_AreCreatedOnFirstUse_ImportingTheOldOnes()
+        ' On a first run the per-user folders do not exist yet.
+        Directory.Delete(Path.Combine(configHome, "Promethean Software Corporation"), True)
         Using conn As New System.Data.SQLite.SQLiteConnection("Data Source=" & DatabasePath)
             conn.Open()
             Using cmd As New System.Data.SQLite.SQLiteCommand("INSERT INTO UserTemplates (State, AOP, FormType, DocumentFileName, FileType, pc, Message, showMessage) VALUES ('MA', 'Probate', 'Wills', 'Old Will', 'doc', 0, 'Read me', 0)", conn)

@@ -11,12 +11,14 @@ Public Class FirmAndConsultationTests
         firm.name = "Lee & Park"
         firm.phone = "555-0100"
         firm.Save()
+        Assert.False(firm.hasChanged)
         firm.city = "Providence"
         firm.SaveAsNew()
         Assert.Equal({"name", "phone", "city"}, changed.ToArray)
         Dim stored = FirmInfo.GetFirm()
         Assert.Equal("Lee & Park", stored.name)
         Assert.Equal("Providence", stored.city)
+        Assert.False(stored.hasChanged)
         stored.Delete()
         Assert.Equal(String.Empty, FirmInfo.GetFirm().name & "")
     End Sub
