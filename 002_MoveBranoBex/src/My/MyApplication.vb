@@ -31,7 +31,7 @@ Namespace My
                         'ignore
                     End Try
                 Finally
-                    If Not webClient Is Nothing Then CType(webClient, IDisposable).Dispose()
+                    If Not webClient Is Nothing Then webClient.Dispose()
                 End Try
             End If
             ' Closing the dialog without a button also yields Cancel. OK and Retry let the program
