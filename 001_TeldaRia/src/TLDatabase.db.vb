@@ -23,6 +23,18 @@ Public Module TL2Database
     Private ConnectionCount As Integer
 
     ''' <summary>
+    ''' Whole years from fromDate to toDate, counted by calendar anniversaries and truncated
+    ''' toward zero: one day short of the tenth anniversary gives 9. A toDate before fromDate
+    ''' gives 0 within a year, else a negative count. The records' age properties use it.
+    ''' </summary>
+    Friend Function WholeYears(ByVal fromDate As Date, ByVal toDate As Date) As Integer
+        Dim years As Integer = toDate.Year - fromDate.Year
+        If years > 0 AndAlso fromDate.AddYears(years) > toDate Then years -= 1
+        If years < 0 AndAlso fromDate.AddYears(years) < toDate Then years += 1
+        Return years
+    End Function
+
+    ''' <summary>
     ''' Only single quotes are doubled; every other character, backslash included, passes through
     ''' unchanged. Example: O'Brien becomes 'O''Brien'. Nothing becomes '', an empty SQL string
     ''' literal rather than NULL.

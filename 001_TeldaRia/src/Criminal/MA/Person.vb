@@ -812,10 +812,7 @@ Public Class Person
         Get
             Dim theAge As String
             If IsDate(dob) Then
-                Dim birth As Date = CDate(dob)
-                Dim years As Integer = Date.Today.Year - birth.Year
-                If years > 0 AndAlso birth.AddYears(years) > Date.Today Then years -= 1
-                theAge = CStr(years)
+                theAge = CStr(WholeYears(CDate(dob), Date.Today))
             Else
                 theAge = String.Empty
             End If

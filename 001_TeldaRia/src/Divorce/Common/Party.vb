@@ -495,10 +495,7 @@ Public Class Party
             If IsDate(dob) Then
                 ' Counts birthdays passed, so leap days do not shift the result. A future dob
                 ' gives 0 or a negative count of years.
-                Dim birth As Date = CDate(dob)
-                Dim years As Integer = Date.Today.Year - birth.Year
-                If years > 0 AndAlso birth.AddYears(years) > Date.Today Then years -= 1
-                Return CStr(years)
+                Return CStr(WholeYears(CDate(dob), Date.Today))
             Else : Return String.Empty
             End If
         End Get

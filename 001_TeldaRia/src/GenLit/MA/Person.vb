@@ -481,10 +481,7 @@ Namespace GenLit.MA
         Public ReadOnly Property age As String
             Get
                 If IsDate(dob) Then
-                    Dim birth As Date = CDate(dob)
-                    Dim years As Integer = DateTime.Today.Year - birth.Year
-                    If years > 0 AndAlso birth.AddYears(years) > DateTime.Today Then years -= 1
-                    Return CStr(years)
+                    Return CStr(WholeYears(CDate(dob), DateTime.Today))
                 Else
                     Return String.Empty
                 End If

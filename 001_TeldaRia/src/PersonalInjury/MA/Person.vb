@@ -487,10 +487,7 @@ Namespace PersonalInjury.MA
         Public ReadOnly Property age() As String
             Get
                 If IsDate(dob) Then
-                    Dim theDob As Date = CDate(dob).Date
-                    Dim theAge As Integer = DateTime.Today.Year - theDob.Year
-                    If theAge > 0 AndAlso theDob.AddYears(theAge) > DateTime.Today Then theAge -= 1
-                    Return CStr(theAge)
+                    Return CStr(WholeYears(CDate(dob).Date, DateTime.Today))
                 Else
                     Return String.Empty
                 End If

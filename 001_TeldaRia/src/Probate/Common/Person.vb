@@ -483,12 +483,6 @@ Public Class Person
             End If
         End Get
     End Property
-    Private Shared Function WholeYears(fromDate As Date, toDate As Date) As Integer
-        Dim years As Integer = toDate.Year - fromDate.Year
-        If years > 0 AndAlso fromDate.AddYears(years) > toDate Then years -= 1
-        If years < 0 AndAlso fromDate.AddYears(years) < toDate Then years += 1
-        Return years
-    End Function
     Public Property gender() As String
 
         Get

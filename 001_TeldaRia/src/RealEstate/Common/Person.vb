@@ -507,10 +507,7 @@ Public Class Person
             If IsDate(dob) Then
                 ' Whole years since birth, one less when this year's birthday has not yet come.
                 ' For example, born 15 June 1990 and today 1 June 2018 gives "27".
-                Dim birth As Date = CDate(dob)
-                Dim years As Integer = Date.Today.Year - birth.Year
-                If years > 0 AndAlso birth.AddYears(years) > Date.Today Then years -= 1
-                Return years.ToString
+                Return WholeYears(CDate(dob), Date.Today).ToString
             Else
                 Return String.Empty
             End If

@@ -410,10 +410,7 @@ Public Class Employee
         Get
             Dim returnString As String
             If IsDate(dob) Then
-                Dim birth As Date = CDate(dob)
-                Dim years As Integer = Date.Today.Year - birth.Year
-                If years > 0 AndAlso birth.AddYears(years) > Date.Today Then years -= 1
-                returnString = CStr(years)
+                returnString = CStr(WholeYears(CDate(dob), Date.Today))
             Else
                 returnString = String.Empty
             End If
