@@ -412,7 +412,7 @@ Public Class Insurer
                 tempAddress.Append([state])
             End If
             If Not String.IsNullOrEmpty(zip) Then
-                If Not String.IsNullOrEmpty(city) Or Not String.IsNullOrEmpty(state) Then tempAddress.Append(" ") Else If tempAddress.Length > 0 Then tempAddress.Append(vbVerticalTab)
+                If tempAddress.Length > 0 Then tempAddress.Append(If(String.IsNullOrEmpty(city) AndAlso String.IsNullOrEmpty(state), vbVerticalTab, " "))
                 tempAddress.Append(zip)
             End If
             Return tempAddress.ToString
@@ -437,7 +437,7 @@ Public Class Insurer
                 tempAddress.Append(CRstate)
             End If
             If Not String.IsNullOrEmpty(CRzip) Then
-                If Not String.IsNullOrEmpty(CRcity) Or Not String.IsNullOrEmpty(CRstate) Then tempAddress.Append(" ") Else If tempAddress.Length > 0 Then tempAddress.Append(vbVerticalTab)
+                If tempAddress.Length > 0 Then tempAddress.Append(If(String.IsNullOrEmpty(CRcity) AndAlso String.IsNullOrEmpty(CRstate), vbVerticalTab, " "))
                 tempAddress.Append(CRzip)
             End If
             Return tempAddress.ToString
