@@ -9,7 +9,7 @@ Public Class DocumentsDB
     ''' <summary>
     ''' This single connection is bound to every command NewCommand creates.
     ''' </summary>
-    Private Shared Connection As SQLite.SQLiteConnection
+    Private Shared Connection As DbConnection
     ''' <summary>
     ''' This holds the provider invariant name chosen from the file extension. It stays Nothing
     ''' until a database is opened or created.
@@ -223,7 +223,7 @@ Public Class DocumentsDB
         End If
         SetDatabaseType(dbFile)
 
-        Connection = CType(CreateDbConnection(MyDatabaseType), SQLite.SQLiteConnection)
+        Connection = CreateDbConnection(MyDatabaseType)
 
         If Not Connection Is Nothing Then
             If Connection.State = ConnectionState.Open Then
