@@ -65,15 +65,23 @@ Public Class Steps
     Private Sub DoStep(ByVal verb As String, ByVal arg As String)
         Select Case verb
             Case "click"
-                Dim b = CType(FindControl(MainForm, arg), ButtonBase)
-                MainForm.BeginInvoke(New MethodInvoker(AddressOf CType(b, Button).PerformClick))
-                ' Queued behind the click, so it returns once the click has been handled.
-                Sync(b.FindForm)
+                Dim form = MainForm
+                Dim b = CType(FindControl(form, arg), ButtonBase)
+                form.BeginInvoke(New MethodInvoker(AddressOf CType(b, Button).PerformClick))
+                ' Queued behind the click, so it returns once the click has been handled. The form is
+                ' taken before the click, which may close it.
+                Sync(form)
             Case "browse"
                 Dim parts = arg.Split(New Char() {"="c}, 2)
                 Dim editor = FindControl(MainForm, parts(0))
                 Dim browse = Descendants(editor).OfType(Of Button).First
-                MainForm.BeginInvoke(New MethodInvoker(AddressOf browse.PerformClick))
+                ' Set once the editor's handler has returned, that is after the dialog has closed and
+                ' the wizard has taken the file (or the cancel).
+                Dim handled As New ManualResetEventSlim
+                MainForm.BeginInvoke(New MethodInvoker(Sub()
+                                                           browse.PerformClick()
+                                                           handled.Set()
+                                                       End Sub))
                 ' Mono's file dialog is a form holding the CommonDialog that shows it; its file name box
                 ' and Save/Open button are fields of that dialog.
                 Dim dialog = WaitFor(Function(f) f.GetType.Name = "DialogForm")
@@ -90,12 +98,14 @@ Public Class Steps
                                                              accept.PerformClick()
                                                          End Sub))
                 End If
-                WaitUntil(Function() Not Application.OpenForms.Cast(Of Form).Contains(dialog))
+                WaitUntil(Function() handled.IsSet)
             Case "page"
-                WaitUntil(Function() CStr(OnUi(MainForm, Function() SelectedPage.Name)) = arg)
+                Dim form = MainForm
+                WaitUntil(Function() CStr(OnUi(form, Function() SelectedPage(form).Name)) = arg)
                 Console.WriteLine("page " & arg)
             Case "state"
-                Console.WriteLine(OnUi(MainForm, Function() "state " & SelectedPage.Name & " back=" & FindControl(MainForm, "btnBack").Enabled & " next=" & FindControl(MainForm, "btnNext").Enabled))
+                Dim form = MainForm
+                Console.WriteLine(OnUi(form, Function() "state " & SelectedPage(form).Name & " back=" & FindControl(form, "btnBack").Enabled & " next=" & FindControl(form, "btnNext").Enabled))
             Case "message"
                 Dim box = WaitFor(Function(f) f.GetType.Name = "MessageBoxForm")
                 Thread.Sleep(300)
@@ -158,12 +168,10 @@ Public Class Steps
         End Get
     End Property
 
-    Private ReadOnly Property SelectedPage As Control
-        Get
-            Dim wizard As Object = FindControl(MainForm, "myWizardControl")
-            Return CType(wizard.Pages(wizard.SelectedPageIndex), Control)
-        End Get
-    End Property
+    Private Shared Function SelectedPage(ByVal form As Form) As Control
+        Dim wizard As Object = FindControl(form, "myWizardControl")
+        Return CType(wizard.Pages(wizard.SelectedPageIndex), Control)
+    End Function
 
     ''' <summary>
     ''' Returns once everything queued to the form before it has run; a form that has closed
@@ -171,7 +179,7 @@ Public Class Steps
     ''' </summary>
     Private Shared Sub Sync(ByVal form As Form)
         Try
-            form.Invoke(New MethodInvoker(Sub() Return))
+            OnUi(form, Function() Nothing)
         Catch ex As InvalidOperationException
         Catch ex As ObjectDisposedException
         End Try
@@ -192,8 +200,12 @@ Public Class Steps
         Return found
     End Function
 
+    ''' <summary>
+    ''' Runs the work through the form's queue and waits for it. Under Mono, Invoke from this thread
+    ''' now and then ran the work before what was queued ahead of it, so it is queued here instead.
+    ''' </summary>
     Private Shared Function OnUi(ByVal form As Form, ByVal work As Func(Of Object)) As Object
-        Return form.Invoke(work)
+        Return form.EndInvoke(form.BeginInvoke(work))
     End Function
 
     Private Shared Function WaitFor(ByVal match As Func(Of Form, Boolean)) As Form
