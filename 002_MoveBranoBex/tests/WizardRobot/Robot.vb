@@ -73,15 +73,16 @@ Public Class Steps
                 Sync(form)
             Case "browse"
                 Dim parts = arg.Split(New Char() {"="c}, 2)
-                Dim editor = FindControl(MainForm, parts(0))
+                Dim form = MainForm
+                Dim editor = FindControl(form, parts(0))
                 Dim browse = Descendants(editor).OfType(Of Button).First
                 ' Set once the editor's handler has returned, that is after the dialog has closed and
                 ' the wizard has taken the file (or the cancel).
                 Dim handled As New ManualResetEventSlim
-                MainForm.BeginInvoke(New MethodInvoker(Sub()
-                                                           browse.PerformClick()
-                                                           handled.Set()
-                                                       End Sub))
+                form.BeginInvoke(New MethodInvoker(Sub()
+                                                       browse.PerformClick()
+                                                       handled.Set()
+                                                   End Sub))
                 ' Mono's file dialog is a form holding the CommonDialog that shows it; its file name box
                 ' and Save/Open button are fields of that dialog.
                 Dim dialog = WaitFor(Function(f) f.GetType.Name = "DialogForm")
